@@ -14,6 +14,13 @@ Public Module NetLog
         WarningMessageBox = 3           ' indicates error handled gracefully and information provided to user via msg box
         Warning = 4                     ' indicates warning, no message provided to user, no functionality compromised
         Information = 5                 ' indicates no error, log as info so can track occurrence of event
+        ' Other names that callers use for the levels above
+        CRITICAL = AbnormalTermination
+        HIGH = [Error]
+        Failure = [Error]
+        Medium = WarningMessageBox
+        WARNING_MSG = WarningMessageBox
+        NOT_SPECIFIED = Information
     End Enum
 
     Private Const cSessionStatsIniName As String = "Session.ini"
@@ -57,10 +64,15 @@ Public Module NetLog
         NORMAL = 2
         DEBUG = 3
         HEAVYDEBUG = 4
+        ' Other names that callers use for the levels above
+        TRACE_L2 = NORMAL
+        DETAILED = DEBUG
+        Verbose = HEAVYDEBUG
     End Enum
 
     Public Enum LOG_ENTRY_TYPE
         [Default] = 1
+        Information = [Default]         ' another name that callers use
         InitialPlaySilences = 2
         InitialAudioSpeed = 3
         StartPlay = 4
