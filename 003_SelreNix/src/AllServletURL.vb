@@ -473,7 +473,7 @@ Public Class AllServletURL
         Dim line As String = ""
         Dim col As New ArrayList
 
-        If FilePath.IsValidRealm(serverName) = False Then
+        If FilePath.IsValidRealm(serverName.ToString) = False Then
             ' Shows a message box and then carries on reading.
             MsgBox(CInt(serverName) & " is not valid realm")
         End If
@@ -503,7 +503,7 @@ Public Class AllServletURL
         Dim urlCollection As ArrayList = Me.getUrlList(serverName)
         Dim url As String
         Dim urls() As String
-        If FilePath.IsValidRealm(serverName) = False Then
+        If FilePath.IsValidRealm(serverName.ToString) = False Then
             MsgBox(CInt(serverName) & " is not valid realm")
         End If
         Try

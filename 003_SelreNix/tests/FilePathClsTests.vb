@@ -1,0 +1,12 @@
+Public Class FilePathClsTests
+
+    <Fact>
+    Public Sub TheRealmListHoldsTheDistinctNamesInFirstSeenOrder()
+        Dim paths As New FilePathCls()
+        paths.AppPath = NewAppFolder()
+        Assert.EndsWith("\", paths.AppPath)
+        Assert.Equal({"ProdURL", "devURL", "PlayURL"}, paths.RealmList("LoginRealm.xml"))
+        Assert.True(paths.IsValidRealm("devURL"))
+        Assert.False(paths.IsValidRealm("DEVURL"))
+    End Sub
+End Class

@@ -1,0 +1,16 @@
+''' <summary>
+''' What the editor host does with each part, one module a part, picked by the first argument.
+''' </summary>
+Module Program
+    Function Main(ByVal args() As String) As Integer
+        Dim rest() As String = args.Skip(1).ToArray()
+        Select Case If(args.Length > 0, args(0).ToLowerInvariant(), "")
+            Case "selrenix"
+                SelreNixHost.Run(rest)
+            Case Else
+                Console.Error.WriteLine("usage: HostExamples selrenix FOLDER REALM INSTITUTION URL")
+                Return 2
+        End Select
+        Return 0
+    End Function
+End Module
