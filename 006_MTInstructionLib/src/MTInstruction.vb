@@ -133,7 +133,9 @@ Imports System.Runtime.InteropServices
             newInstructionDS.ReadXml(XmlReader.Create(XmlResponseStream(Trim(mtInstructionString)), readerSettings))
             NetLog.GlobalTrace("MTInstructionLib.MTInstruction.ReBuildInstructions", "Loading the Response string into a dataset", NetLog.TRACE_LEVEL.Verbose, True, False, NetLog.LOG_ENTRY_TYPE.Information)
             ' The new data is parsed before the cached file is read, so a malformed editor
-            ' string fails here and the file is not changed.
+            ' string fails here and the file is not changed. Rows read by an earlier call are
+            ' dropped first, so the file's other tables are written back once, not doubled.
+            m_InstructionDS.Clear()
             m_InstructionDS.ReadXml(instructionFileP)
             ' Clearing the rows instead of replacing the table keeps the schema read from the
             ' cached file. If the editor string has no such table, the cached table is left

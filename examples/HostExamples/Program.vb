@@ -7,8 +7,11 @@ Module Program
         Select Case If(args.Length > 0, args(0).ToLowerInvariant(), "")
             Case "selrenix"
                 SelreNixHost.Run(rest)
+            Case "mtinstruction"
+                MTInstructionHost.Run(rest)
             Case Else
-                Console.Error.WriteLine("usage: HostExamples selrenix FOLDER REALM INSTITUTION URL")
+                Console.Error.WriteLine("usage: HostExamples selrenix FOLDER REALM INSTITUTION URL" & vbLf &
+                                        "       HostExamples mtinstruction APPFOLDER UTTERANCEID")
                 Return 2
         End Select
         Return 0
