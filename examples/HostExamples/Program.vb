@@ -9,9 +9,12 @@ Module Program
                 SelreNixHost.Run(rest)
             Case "mtinstruction"
                 MTInstructionHost.Run(rest)
+            Case "ownerlist"
+                OwnerListHost.Run(rest)
             Case Else
                 Console.Error.WriteLine("usage: HostExamples selrenix FOLDER REALM INSTITUTION URL" & vbLf &
-                                        "       HostExamples mtinstruction APPFOLDER UTTERANCEID")
+                                        "       HostExamples mtinstruction APPFOLDER UTTERANCEID" & vbLf &
+                                        "       HostExamples ownerlist OWNERSFILE")
                 Return 2
         End Select
         Return 0
