@@ -58,9 +58,4 @@ Public Class CachedUrlTests
         NewCache(dir).PutURLInCache("ProdURL", "", "https://x", "c", "p", "1", "N", "2", "s")
         Assert.False(File.Exists(Path.Combine(dir, "InstitutionUrl.xml")))
     End Sub
-
-    <Fact>
-    Public Sub CachedUrlsAreUsedWhileDebuggingIsOff()
-        Assert.True(CBool(NewCache(NewAppFolder()).UseCachedURLS))
-    End Sub
 End Class

@@ -14,6 +14,7 @@ Public Class DebuggingTests
 
     <Fact>
     Public Sub TheFirstUseWritesTheDefaultsWithDebuggingOff()
+        File.Delete(DebugFile)
         Try
             Dim servlets As New AllServletURL()
             Assert.False(servlets.UseDebugReponses)
@@ -28,6 +29,7 @@ Public Class DebuggingTests
 
     <Fact>
     Public Sub DebugResponsesAreWrittenAndHandedOutInTurn()
+        File.Delete(DebugFile)
         Try
             Dim servlets As New AllServletURL()
             Assert.False(servlets.UseDebugReponses)

@@ -14,7 +14,9 @@ Public Class NetLogTests
     End Function
 
     Private Shared Sub InOwnDomain(ByVal dir As String, ByVal body As CrossAppDomainDelegate)
-        Dim domain As AppDomain = AppDomain.CreateDomain("NetLog", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Dim setup As New AppDomainSetup()
+        setup.ApplicationBase = Path.GetDirectoryName(GetType(NetLogTests).Assembly.Location)
+        Dim domain As AppDomain = AppDomain.CreateDomain("NetLog", Nothing, setup)
         Try
             domain.SetData("dir", dir)
             domain.DoCallBack(body)
