@@ -7,12 +7,15 @@ Module Program
         Select Case If(args.Length > 0, args(0).ToLowerInvariant(), "")
             Case "selrenix"
                 SelreNixHost.Run(rest)
+            Case "footpedal"
+                FootPedalHost.Run(rest)
             Case "mtinstruction"
                 MTInstructionHost.Run(rest)
             Case "ownerlist"
                 OwnerListHost.Run(rest)
             Case Else
                 Console.Error.WriteLine("usage: HostExamples selrenix FOLDER REALM INSTITUTION URL" & vbLf &
+                                        "       HostExamples footpedal USB|COM1..COM6" & vbLf &
                                         "       HostExamples mtinstruction APPFOLDER UTTERANCEID" & vbLf &
                                         "       HostExamples ownerlist OWNERSFILE")
                 Return 2

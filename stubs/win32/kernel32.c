@@ -177,6 +177,14 @@ static void complete_reads(void)
     }
 }
 
+static int queued_reports(void)
+{
+    int count = 0;
+    for (int i = 0; i < MAX_HANDLES; i++)
+        if (handles[i].kind == DEVICE && handles[i].generation == generation) count += handles[i].count;
+    return count;
+}
+
 static void feed_line(char *line, int mine)
 {
     char *text = line;
@@ -187,6 +195,14 @@ static void feed_line(char *line, int mine)
     stub_device_change_fn notify = NULL;
     int arrived = 0;
     pthread_mutex_lock(&lock);
+    if (strcmp(text, "remove") == 0) {
+        /* The reports sent before the removal are read first (for up to a second). */
+        for (int wait = 0; wait < 100 && queued_reports() > 0; wait++) {
+            pthread_mutex_unlock(&lock);
+            usleep(10000);
+            pthread_mutex_lock(&lock);
+        }
+    }
     if (mine != generation) {
         /* a line of a device that has been unplugged by new settings */
     } else if (strcmp(text, "remove") == 0 || strcmp(text, "arrive") == 0) {

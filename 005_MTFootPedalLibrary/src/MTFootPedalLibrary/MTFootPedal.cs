@@ -169,6 +169,41 @@ namespace MTFootPedalLibrary
         private string[] m_CommPortNames = new string[] { "", "COM1", "COM2", "COM3", "COM4", "COM5", "COM6" };
 
         /// <summary>
+        /// Keeps the chosen device, makes its pedal source and attaches the source's events to the
+        /// handlers below. The USB pedal starts monitoring once it is found; a serial pedal is
+        /// connected to the port that the device names. Returns whether the pedal is ready.
+        /// </summary>
+        [DispId(1)]
+        public bool Initialize(FootPedalInputDevice InputDevice, bool FirstInitialization)
+        {
+            ODS("MTFootPedalLibrary.MTFootPedal.Initialize", "InputDevice: " + InputDevice.ToString());
+            m_InputDevice = InputDevice;
+
+            if (InputDevice == FootPedalInputDevice.USB) {
+                m_USBFootPedal = new USBFootPedal();
+                m_USBFootPedal.OnLeftButton += m_USBFootPedal_OnLeftButton;
+                m_USBFootPedal.OnCenterButton += m_USBFootPedal_OnCenterButton;
+                m_USBFootPedal.OnRightButton += m_USBFootPedal_OnRightButton;
+                m_USBFootPedal.OnStop += m_USBFootPedal_OnStop;
+                m_USBFootPedal.OnError += m_USBFootPedal_OnError;
+                if (!m_USBFootPedal.Initialize(FirstInitialization)) {
+                    return false;
+                }
+                m_USBFootPedal.StartMonitoring();
+                return true;
+            }
+
+            m_SerialFootPedal = new FOOTPEDALMTASERVERLib.PedalPort();
+            m_SerialFootPedal.OnLeftPedal += m_SerialFootPedal_OnLeftPedal;
+            m_SerialFootPedal.OnCenterPedal += m_SerialFootPedal_OnCenterPedal;
+            m_SerialFootPedal.OnRightPedal += m_SerialFootPedal_OnRightPedal;
+            m_SerialFootPedal.OnStop += m_SerialFootPedal_OnStop;
+            m_SerialFootPedal.OnError += m_SerialFootPedal_OnError;
+            m_SerialFootPedal.OnOtherCommEvent += m_SerialFootPedal_OnOtherCommEvent;
+            return m_SerialFootPedal.Connect(m_CommPortNames[(int)InputDevice]);
+        }
+
+        /// <summary>
         /// Releases whichever pedal sources are held and nulls them, so a second call does nothing
         /// and Initialize can start over from a clean state.
         /// </summary>
