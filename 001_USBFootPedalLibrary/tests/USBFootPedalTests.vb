@@ -85,6 +85,8 @@ Public Class USBFootPedalTests
         recorder.Send("00 01 00")
         recorder.WaitFor(1)
         recorder.Pedal.StopMonitoring()
+        ' Once the worker has ended, a report waits for the next start.
+        recorder.Settle()
         recorder.Send("00 00 00")
         Assert.Equal({"left ButtonDown"}, recorder.Settle())
         recorder.Pedal.StartMonitoring()

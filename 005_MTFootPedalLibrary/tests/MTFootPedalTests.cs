@@ -120,6 +120,7 @@ namespace MTFootPedalLibrary.Tests
 
             Assert.True(m_Pedal.Initialize(FootPedalInputDevice.USB, true));
             m_Pedal.CleanUp();
+            Settle(); // the pedal's worker ends
             File.AppendAllLines(m_UsbInput, new[] { "00 04 00" });
             Assert.Empty(Settle());
 

@@ -3,7 +3,6 @@ Option Explicit On
 Imports System.Xml
 Imports DotNetTraceLibrary.NetLog
 Imports System.Windows
-Imports System.EventHandler
 Imports System.EventArgs
 Imports System.Object
 

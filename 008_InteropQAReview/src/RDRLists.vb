@@ -56,6 +56,10 @@ Public Class RDRReviewerList
 
     Public Event SelectionChange()
 
+    Private Sub m_ComboBox_CloseMe(ByVal comboTxt As String) Handles m_ComboBox.CloseMe
+        RaiseEvent SelectionChange()
+    End Sub
+
 #End Region
 
 #Region " Public Methods "
@@ -221,6 +225,10 @@ Public Class RDRTranscriptionistList
 #Region " Events "
 
     Public Event SelectionChange()
+
+    Private Sub m_ComboBox_CloseMe(ByVal comboTxt As String) Handles m_ComboBox.CloseMe
+        RaiseEvent SelectionChange()
+    End Sub
 
 #End Region
 

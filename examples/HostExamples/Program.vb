@@ -13,11 +13,14 @@ Module Program
                 MTInstructionHost.Run(rest)
             Case "ownerlist"
                 OwnerListHost.Run(rest)
+            Case "qareview"
+                QAReviewHost.Run(rest)
             Case Else
                 Console.Error.WriteLine("usage: HostExamples selrenix FOLDER REALM INSTITUTION URL" & vbLf &
                                         "       HostExamples footpedal USB|COM1..COM6" & vbLf &
                                         "       HostExamples mtinstruction APPFOLDER UTTERANCEID" & vbLf &
-                                        "       HostExamples ownerlist OWNERSFILE")
+                                        "       HostExamples ownerlist OWNERSFILE" & vbLf &
+                                        "       HostExamples qareview CRITERIAFILE LISTSFILE [TRANSCRIPTIONISTLOGIN]")
                 Return 2
         End Select
         Return 0
