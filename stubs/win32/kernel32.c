@@ -59,7 +59,7 @@ static pthread_cond_t changed = PTHREAD_COND_INITIALIZER;
 static handle_t handles[MAX_HANDLES];
 
 /* The stand-in device. */
-static int settings_read, has_device, attached, vendor, product, version, report_length = 3;
+static int attached, vendor, product, version, report_length = 3;
 static char device_path[160];
 static char *input_path;
 static int feed_started, generation;
@@ -107,14 +107,12 @@ static void read_settings(void)
         strncat(now, value ? value : "-", sizeof now - strlen(now) - 2);
         strcat(now, "|");
     }
-    if (settings_read && strcmp(now, key) == 0) return;
+    if (strcmp(now, key) == 0) return;
     strcpy(key, now);
-    settings_read = 1;
     generation++;
     fail_old_reads();
     feed_started = 0;
-    has_device = getenv("USBPEDAL_VENDOR") && getenv("USBPEDAL_PRODUCT");
-    attached = has_device;
+    attached = getenv("USBPEDAL_VENDOR") && getenv("USBPEDAL_PRODUCT");
     vendor = env_int("USBPEDAL_VENDOR", 0);
     product = env_int("USBPEDAL_PRODUCT", 0);
     version = env_int("USBPEDAL_VERSION", 0);
