@@ -62,8 +62,7 @@ Public Class USBFootPedalTests
         "left ButtonDown", "left ButtonUp", "center ButtonDown", "center ButtonUp", "right ButtonDown", "right ButtonUp",
         "center ButtonDown", "left ButtonDown", "center ButtonUp", "left ButtonUp", "right ButtonDown", "right ButtonUp"}
 
-    <Fact>
-    Public Sub ReportsRaiseButtonEvents()
+    Private Sub ReportsRaiseTheExpectedEvents()
         Dim recorder As PedalRecorder = Started(New PedalRecorder())
         recorder.Send(Reports)
         Assert.Equal(Expected, recorder.WaitFor(Expected.Length))
@@ -71,12 +70,14 @@ Public Class USBFootPedalTests
     End Sub
 
     <Fact>
+    Public Sub ReportsRaiseButtonEvents()
+        ReportsRaiseTheExpectedEvents()
+    End Sub
+
+    <Fact>
     Public Sub TheOldReadingPathRaisesTheSameEvents()
         File.WriteAllText(Path.Combine(m_AppData, "bradaTro", "EditScriptMT", "UseOldUSB.flg"), "")
-        Dim recorder As PedalRecorder = Started(New PedalRecorder())
-        recorder.Send(Reports)
-        Assert.Equal(Expected, recorder.WaitFor(Expected.Length))
-        Assert.Equal(Expected, recorder.Settle())
+        ReportsRaiseTheExpectedEvents()
     End Sub
 
     <Fact>
