@@ -57,45 +57,39 @@ static pthread_mutex_t lock = PTHREAD_MUTEX_INITIALIZER;
 static intptr_t windows[MAX_REGISTRATIONS];
 
 typedef struct note { intptr_t hwnd; int arrived; struct note *next; char path[]; } note_t;
-static pthread_cond_t noted = PTHREAD_COND_INITIALIZER;
 static note_t *notes;
-static int poster_started;
+static int poster_running;
 
-/* Posts a message to one of this program's windows through Mono's message queue, from a
- * thread that stays attached to the runtime (as a background thread) for the program's life. */
+/* Posts the pending messages to this program's windows through Mono's message queue, from a
+ * thread attached to the runtime that ends when none is left, so that it never holds the
+ * program open at exit. */
 static void *poster(void *unused)
 {
     (void)unused;
     void *(*root_domain)(void) = dlsym(RTLD_DEFAULT, "mono_get_root_domain");
     void *(*thread_attach)(void *) = dlsym(RTLD_DEFAULT, "mono_thread_attach");
+    void (*thread_detach)(void *) = dlsym(RTLD_DEFAULT, "mono_thread_detach");
     void *(*image_loaded)(const char *) = dlsym(RTLD_DEFAULT, "mono_image_loaded");
     void *(*class_from_name)(void *, const char *, const char *) = dlsym(RTLD_DEFAULT, "mono_class_from_name");
     void *(*method_from_name)(void *, const char *, int) = dlsym(RTLD_DEFAULT, "mono_class_get_method_from_name");
     void *(*invoke)(void *, void *, void **, void **) = dlsym(RTLD_DEFAULT, "mono_runtime_invoke");
-    void *(*object_class)(void *) = dlsym(RTLD_DEFAULT, "mono_object_get_class");
-    void *(*enter_gc_safe)(void **) = dlsym(RTLD_DEFAULT, "mono_threads_enter_gc_safe_region");
-    void (*exit_gc_safe)(void *, void **) = dlsym(RTLD_DEFAULT, "mono_threads_exit_gc_safe_region");
-    if (!root_domain || !thread_attach || !image_loaded || !class_from_name || !method_from_name || !invoke || !object_class ||
-        !enter_gc_safe || !exit_gc_safe) return NULL;
+    if (!root_domain || !thread_attach || !thread_detach || !image_loaded || !class_from_name || !method_from_name || !invoke) {
+        pthread_mutex_lock(&lock);
+        poster_running = 0;
+        pthread_mutex_unlock(&lock);
+        return NULL;
+    }
 
     void *thread = thread_attach(root_domain());
-    void *exception = NULL;
-    void *set_background = method_from_name(object_class(thread), "set_IsBackground", 1);
-    int yes = 1;
-    void *yes_arg[1] = { &yes };
-    if (set_background) invoke(set_background, thread, yes_arg, &exception);
-
     for (;;) {
-        /* While it waits, the runtime may stop the world without this thread's help. */
-        void *stack_marker;
-        void *cookie = enter_gc_safe(&stack_marker);
         pthread_mutex_lock(&lock);
-        while (!notes) pthread_cond_wait(&noted, &lock);
         note_t *note = notes;
-        notes = note->next;
+        if (note) notes = note->next;
+        else poster_running = 0;
         pthread_mutex_unlock(&lock);
-        exit_gc_safe(cookie, &stack_marker);
+        if (!note) break;
 
+        void *exception = NULL;
         void *image = image_loaded("System.Windows.Forms");
         void *xplatui = image ? class_from_name(image, "System.Windows.Forms", "XplatUI") : NULL;
         void *post = xplatui ? method_from_name(xplatui, "PostMessage", 4) : NULL;
@@ -114,6 +108,7 @@ static void *poster(void *unused)
         }
         free(note);
     }
+    thread_detach(thread);
     return NULL;
 }
 
@@ -121,11 +116,6 @@ static void *poster(void *unused)
 static void device_changed(int arrived, const char *path)
 {
     pthread_mutex_lock(&lock);
-    if (!poster_started) {
-        pthread_t thread;
-        poster_started = pthread_create(&thread, NULL, poster, NULL) == 0;
-        if (poster_started) pthread_detach(thread);
-    }
     note_t **tail = &notes;
     while (*tail) tail = &(*tail)->next;
     for (int i = 0; i < MAX_REGISTRATIONS; i++) {
@@ -137,7 +127,11 @@ static void device_changed(int arrived, const char *path)
         *tail = note;
         tail = &note->next;
     }
-    pthread_cond_broadcast(&noted);
+    if (!poster_running) {
+        pthread_t thread;
+        poster_running = pthread_create(&thread, NULL, poster, NULL) == 0;
+        if (poster_running) pthread_detach(thread);
+    }
     pthread_mutex_unlock(&lock);
 }
 
