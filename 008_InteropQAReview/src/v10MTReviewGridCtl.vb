@@ -622,7 +622,7 @@ Partial Public Class v10MTReviewGridCtl
                 'Set the column header style.
                 .Visible = visible
                 .HeaderText = headerText
-                .Width = width
+                .Width = Math.Max(width, .MinimumWidth) ' as .NET does; Mono throws below MinimumWidth
                 .DisplayIndex = displayIndex
                 .ReadOnly = isReadOnly
                 .DefaultCellStyle.BackColor = backColor

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 
 ''' <summary>
 ''' What the control tests share: NetLog writes to a temporary folder, files are made there, and a
@@ -47,4 +48,61 @@ Friend Module Ui
         Application.DoEvents()
         Return form
     End Function
+
+    Private ReadOnly ControlWndProc As MethodInfo = GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
+
+    ''' <summary>
+    ''' A key pressed on the control as Windows' message loop hands it on: PreProcessControlMessage
+    ''' (ProcessCmdKey up the parents, ProcessDialogKey), then the control's own WndProc unless that
+    ''' took it. Mono's queue does not pre-process posted keys, so the test delivers them itself.
+    ''' </summary>
+    Public Sub PressKey(ByVal target As Control, ByVal key As Keys)
+        For Each msg As Integer In {&H100, &H101}
+            Dim m As Message = Message.Create(target.Handle, msg, New IntPtr(key), IntPtr.Zero)
+            If target.PreProcessControlMessage(m) <> PreProcessControlState.MessageProcessed Then
+                ControlWndProc.Invoke(target, New Object() {m})
+            End If
+            Application.DoEvents()
+        Next
+    End Sub
+
+    ''' <summary>A left click at a point of the control (button down, then up).</summary>
+    Public Sub ClickAt(ByVal target As Control, ByVal point As Point)
+        For Each msg As Integer In {&H201, &H202}
+            Dim m As Message = Message.Create(target.Handle, msg, New IntPtr(If(msg = &H201, 1, 0)), New IntPtr(point.Y << 16 Or point.X))
+            ControlWndProc.Invoke(target, New Object() {m})
+            Application.DoEvents()
+        Next
+    End Sub
 End Module
+
+''' <summary>
+''' While it lives, answers each message box that opens as a user does, with the button named
+''' as Answer (or the only one), and keeps the boxes' captions.
+''' </summary>
+Friend Class MessageBoxes
+    Implements IDisposable
+
+    Public Answer As DialogResult = DialogResult.OK
+    Public ReadOnly Captions As New List(Of String)
+    Private ReadOnly m_Timer As New Timer()
+
+    Public Sub New()
+        m_Timer.Interval = 100
+        AddHandler m_Timer.Tick, AddressOf AnswerOpenBoxes
+        m_Timer.Start()
+    End Sub
+
+    Private Sub AnswerOpenBoxes(ByVal sender As Object, ByVal e As EventArgs)
+        For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().FullName.Contains("MessageBox")).ToArray()
+            Captions.Add(box.Text)
+            Dim buttons() As Button = box.Controls.OfType(Of Button)().ToArray()
+            Dim pick As Button = If(buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = Answer.ToString()), buttons.First())
+            pick.PerformClick()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Timer.Dispose()
+    End Sub
+End Class

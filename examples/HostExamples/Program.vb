@@ -15,12 +15,15 @@ Module Program
                 OwnerListHost.Run(rest)
             Case "qareview"
                 QAReviewHost.Run(rest)
+            Case "mtreview"
+                MTReviewHost.Run(rest)
             Case Else
                 Console.Error.WriteLine("usage: HostExamples selrenix FOLDER REALM INSTITUTION URL" & vbLf &
                                         "       HostExamples footpedal USB|COM1..COM6" & vbLf &
                                         "       HostExamples mtinstruction APPFOLDER UTTERANCEID" & vbLf &
                                         "       HostExamples ownerlist OWNERSFILE" & vbLf &
-                                        "       HostExamples qareview CRITERIAFILE LISTSFILE [TRANSCRIPTIONISTLOGIN]")
+                                        "       HostExamples qareview CRITERIAFILE LISTSFILE [TRANSCRIPTIONISTLOGIN]" & vbLf &
+                                        "       HostExamples mtreview CRITERIAFILE REVIEWFILE CODE ORIGINAL CORRECTED [COMMENT]")
                 Return 2
         End Select
         Return 0
