@@ -291,8 +291,9 @@ Public Class HeaderCtl
 				Dim errDescriptionCol As New DataGridViewComboBoxColumn
 				errDescriptionCol.Name = "description"
 				errDescriptionCol.DataSource = m_CriteriaDescriptionList
-				' The replacement combo column has no DataPropertyName yet. It is bound to
-				' errorDescription by the ReDefineColumn call for "description" further down.
+				' Bound to errorDescription before it is added: Mono binds a column only when it is
+				' added (or the grid rebinds). ReDefineColumn for "description" sets the same name.
+				errDescriptionCol.DataPropertyName = "errorDescription"
 				GradingGrid.Columns.Remove("errorDescription")
 				GradingGrid.Columns.Add(errDescriptionCol)
 
@@ -401,6 +402,10 @@ Public Class HeaderCtl
 
 			If width <> -1 Then column.Width = width
 			If displayIndex <> -1 Then column.DisplayIndex = displayIndex
+			' Mono leaves a moved column beside the one it displaces (.NET puts it in place); one more
+			' move past the other, of that column or of this one, finishes it there.
+			If displayIndex <> -1 AndAlso column.DisplayIndex > displayIndex Then GradingGrid.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.DisplayIndex = displayIndex).DisplayIndex = displayIndex + 2
+			If column.DisplayIndex < displayIndex Then column.DisplayIndex = displayIndex + 1
 
 			If headerText <> String.Empty Then column.HeaderText = headerText
 			If readOnlyMode Then column.ReadOnly = True
@@ -472,11 +477,9 @@ Public Class HeaderCtl
 			'This sub is called when a cell editing is in progress.  ignore rowfocus events from focus while adding a row.
 			m_IgnoreRowFocus = True
 
-			' While the grid is bound to this empty table, the row added to m_GridSet below raises
-			' no grid row events. The grid is rebound to the real table afterwards.
-			Dim nullSet As New DataSet
-			nullSet.Tables.Add()
-			GradingGrid.DataSource = nullSet.Tables(0)
+			' While the grid shows no new-row placeholder, the row added to m_GridSet below is not
+			' mixed up with it. The placeholder comes back afterwards.
+			GradingGrid.AllowUserToAddRows = False
 
 			' RowID only grows while the grid holds rows. ClearGriddata is the only place that
 			' resets it.
@@ -492,13 +495,13 @@ Public Class HeaderCtl
 
 			RaiseEvent CreateBookmark(bookmark, strBookmarkDescription)
 
-			'Resync the grid object to the new dataset and precalculate the score
-			GradingGrid.DataSource = m_GridSet.Tables(0)
+			'Show the placeholder again and precalculate the score
+			GradingGrid.AllowUserToAddRows = True
 			GradingGrid.Update()
 			GradingGrid_UpdateScore()
 
-			'set the new current cell
-			GradingGrid.CurrentCell = GradingGrid.Rows(GradingGrid.NewRowIndex).Cells(GridColumnIndexes.Description)
+			'set the new current cell; on Mono this move alone starts a blank row in the table
+			If Type.GetType("Mono.Runtime") Is Nothing Then GradingGrid.CurrentCell = GradingGrid.Rows(GradingGrid.NewRowIndex).Cells(GridColumnIndexes.Description)
 			m_IgnoreRowFocus = False	'restore focus event processing
 			drow = Nothing
 
@@ -732,7 +735,10 @@ Public Class HeaderCtl
 				' ReadXml appends rows to the existing table. ClearGriddata above keeps a reload
 				' from duplicating rows. m_GridSet must already exist, so Init has to run before
 				' loading.
+				' The placeholder is hidden while the table fills: Mono shows one row too few otherwise.
+				GradingGrid.AllowUserToAddRows = False
 				m_GridSet.ReadXml(GradesXMLFile)
+				GradingGrid.AllowUserToAddRows = (Mode = QAMode.QAReview)
 				'Adjust the rowID to work from the largest key.. now that the grid is loaded with its data
 				UpdateRowID()
 				GradingGrid.Sort(GradingGrid.Columns("bookmark"), System.ComponentModel.ListSortDirection.Ascending)
@@ -1082,7 +1088,7 @@ Public Class HeaderCtl
 
 				Return True
 
-			ElseIf GradingGrid.IsCurrentCellInEditMode And GradingGrid.CurrentCell.ColumnIndex = GridColumnIndexes.Description Then
+			ElseIf GradingGrid.IsCurrentCellInEditMode AndAlso GradingGrid.CurrentCell.ColumnIndex = GridColumnIndexes.Description Then
 
 				If keyEventCode = Keys.Escape Then
 					UpdateAutocompleteComboBoxCell(True)
@@ -1091,8 +1097,9 @@ Public Class HeaderCtl
 				End If
 
 				'reopen the dropdown list when the combobox text is being cleared with backspace or delete
-				If Me.ActiveControl.ToString = m_AutoCompleteCombo.ToString And keyEventCode = Keys.Back And (m_AutoCompleteCombo.Text.Length <= 1 Or m_AutoCompleteCombo.Text.Length = m_AutoCompleteCombo.SelectedText.Length) _
-					Or m_AutoCompleteCombo.Text.Length = m_AutoCompleteCombo.SelectedText.Length And keyEventCode = Keys.Delete Then
+				'(only those keys ask for the selected text: once Enter or Escape ended the edit, Mono's combo cannot answer)
+				If (keyEventCode = Keys.Back Or keyEventCode = Keys.Delete) AndAlso (Me.ActiveControl.ToString = m_AutoCompleteCombo.ToString And keyEventCode = Keys.Back And (m_AutoCompleteCombo.Text.Length <= 1 Or m_AutoCompleteCombo.Text.Length = m_AutoCompleteCombo.SelectedText.Length) _
+					Or m_AutoCompleteCombo.Text.Length = m_AutoCompleteCombo.SelectedText.Length And keyEventCode = Keys.Delete) Then
 					m_AutoCompleteCombo.DroppedDown = True
 				End If
 			ElseIf keyEventCode = Keys.Delete Then

@@ -49,6 +49,11 @@ Friend Module Ui
         Return form
     End Function
 
+    ''' <summary>A score as the grids show it.</summary>
+    Public Function Percent(ByVal value As Double) As String
+        Return CStr(value) & "%"
+    End Function
+
     Private ReadOnly ControlWndProc As MethodInfo = GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
 
     ''' <summary>
@@ -58,6 +63,7 @@ Friend Module Ui
     ''' </summary>
     Public Sub PressKey(ByVal target As Control, ByVal key As Keys)
         For Each msg As Integer In {&H100, &H101}
+            If target.IsDisposed Then Exit For ' an editor that the key closed gets no key up
             Dim m As Message = Message.Create(target.Handle, msg, New IntPtr(key), IntPtr.Zero)
             If target.PreProcessControlMessage(m) <> PreProcessControlState.MessageProcessed Then
                 ControlWndProc.Invoke(target, New Object() {m})

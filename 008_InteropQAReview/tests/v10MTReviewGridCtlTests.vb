@@ -46,10 +46,6 @@ Public Class v10MTReviewGridCtlTests
         Return review.MTReviewGrid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(name).Value)).ToArray()
     End Function
 
-    Private Shared Function Score(ByVal value As Double) As String
-        Return CStr(value) & "%"
-    End Function
-
     <Fact>
     Public Sub TheDisplayLaysOutTheColumnsAndScoresAnEmptyGrid()
         Dim review As New v10MTReviewGridCtl(), events As New List(Of String)
@@ -96,10 +92,10 @@ Public Class v10MTReviewGridCtlTests
             Dim cells As DataGridViewCellCollection = review.MTReviewGrid.Rows(0).Cells
             Assert.Equal({"1", "Wrong dose", "3", "revsmith", "mtjones", "dose", "31", "Critical", "escriptionv10bkmk", "0", "2", "0000001", "100 mg", "10 mg"},
                          cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value)).ToArray())
-            Assert.Equal(Score((40 - 3) * 100 / 40), review.lblAccuracyValue.Text)
+            Assert.Equal(Percent((40 - 3) * 100 / 40), review.lblAccuracyValue.Text)
 
             review.AddGridRowFromComboboxSelection("Misspelling", "recieve", "receive", "")
-            Assert.Equal(Score((40 - 3.5) * 100 / 40), review.lblAccuracyValue.Text)
+            Assert.Equal(Percent((40 - 3.5) * 100 / 40), review.lblAccuracyValue.Text)
             review.AddGridRowFromComboboxSelection("Not a criterion", "a", "b", "")
             Assert.Equal({"1", "2"}, Column(review, "BookmarkNumber"))
             Assert.False(review.GridIsEmpty())
@@ -146,7 +142,7 @@ Public Class v10MTReviewGridCtlTests
             Assert.Equal({"name", "typo", ""}, Column(review, "Comment"))
             Assert.Equal({True, False, False}, review.MTReviewGrid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells("Comment").ReadOnly).ToArray())
             Assert.Equal({"escriptionv10bkmk1", "escriptionv10bkmk2", "escriptionv10bkmk10", ""}, review.BookmarkList)
-            Assert.Equal(Score((40 - 3.5) * 100 / 40), review.lblAccuracyValue.Text)
+            Assert.Equal(Percent((40 - 3.5) * 100 / 40), review.lblAccuracyValue.Text)
             events.Clear()
             review.AddGridRowFromComboboxSelection("Wrong name", "Jon", "John", "")
             Assert.Contains("create escriptionv10bkmk11 11 - Wrong name (1) John", events)
@@ -231,7 +227,7 @@ Public Class v10MTReviewGridCtlTests
             PressKey(grid, Keys.Delete)
             Assert.Contains("delete escriptionv10bkmk2", events)
             Assert.Equal({"1", "10"}, Column(review, "BookmarkNumber"))
-            Assert.Equal(Score((40 - 3) * 100 / 40), review.lblAccuracyValue.Text)
+            Assert.Equal(Percent((40 - 3) * 100 / 40), review.lblAccuracyValue.Text)
         End Using
     End Sub
 End Class

@@ -15,6 +15,8 @@ Module Program
                 OwnerListHost.Run(rest)
             Case "qareview"
                 QAReviewHost.Run(rest)
+            Case "qagrid"
+                QAGridHost.Run(rest)
             Case "mtreview"
                 MTReviewHost.Run(rest)
             Case Else
@@ -23,6 +25,7 @@ Module Program
                                         "       HostExamples mtinstruction APPFOLDER UTTERANCEID" & vbLf &
                                         "       HostExamples ownerlist OWNERSFILE" & vbLf &
                                         "       HostExamples qareview CRITERIAFILE LISTSFILE [TRANSCRIPTIONISTLOGIN]" & vbLf &
+                                        "       HostExamples qagrid CRITERIAFILE GRADESFILE [DESCRIPTION...]" & vbLf &
                                         "       HostExamples mtreview CRITERIAFILE REVIEWFILE CODE ORIGINAL CORRECTED [COMMENT]")
                 Return 2
         End Select
