@@ -36,15 +36,6 @@ Public Class HeaderCtlTests
         Return form
     End Function
 
-    Private Shared Function Column(ByVal grading As HeaderCtl, ByVal name As String) As String()
-        Return grading.GradingGrid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(name).Value)).ToArray()
-    End Function
-
-    Private Shared Sub ClickCell(ByVal grid As DataGridView, ByVal column As String, ByVal row As Integer)
-        Dim bounds As Rectangle = grid.GetCellDisplayRectangle(grid.Columns(column).Index, row, False)
-        ClickAt(grid, New Point(bounds.Left + 5, bounds.Top + bounds.Height \ 2))
-    End Sub
-
     <Fact>
     Public Sub AddedRowsShowTheirCriterionAndTheScore()
         Dim grading As New HeaderCtl(), events As New List(Of String)
@@ -55,9 +46,9 @@ Public Class HeaderCtlTests
             grading.AddGridRowFromComboboxSelection("Not a criterion")
             grading.AddGridRowFromComboboxSelection("Patient's name wrong")
             Assert.Equal({"create escriptionbkmk1 [1 - Wrong dose (3)]", "create escriptionbkmk2 [2 - Patient's name wrong (1)]"}, events)
-            Assert.Equal({"Wrong dose", "Patient's name wrong"}, Column(grading, "description"))
+            Assert.Equal({"Wrong dose", "Patient's name wrong"}, Column(grading.GradingGrid, "description"))
             Assert.Equal({"Wrong dose", "Patient's name wrong"}, grading.GradingGrid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells("description").FormattedValue)).ToArray())
-            Assert.Equal({"Critical", "Major"}, Column(grading, "severityDescription"))
+            Assert.Equal({"Critical", "Major"}, Column(grading.GradingGrid, "severityDescription"))
             Assert.Equal(Percent((200 - 4) * 100 / 200), grading.lblAccuracyValue.Text)
             Assert.False(grading.GridIsEmpty())
             Assert.Empty(boxes.Captions)
@@ -93,8 +84,8 @@ Public Class HeaderCtlTests
         Using boxes As New MessageBoxes(), form As Form = Open(grading, events, 0)
             grading.GradesXMLFile = file
             grading.LoadGridXML()
-            Assert.Equal({"1", "10", "2"}, Column(grading, "bookmark"))
-            Assert.Equal({"name", "", "typo"}, Column(grading, "comment"))
+            Assert.Equal({"1", "10", "2"}, Column(grading.GradingGrid, "bookmark"))
+            Assert.Equal({"name", "", "typo"}, Column(grading.GradingGrid, "comment"))
             Assert.Equal(Percent((200 - 4.5) * 100 / 200), grading.lblAccuracyValue.Text)
             grading.AddGridRowFromComboboxSelection("Misspelling")
             Assert.Contains("create escriptionbkmk11 [11 - Misspelling (0.5)]", events)
@@ -111,7 +102,7 @@ Public Class HeaderCtlTests
             Assert.True(reloaded.GridIsEmpty())
             reloaded.GradesXMLFile = file
             reloaded.LoadGridXML()
-            Assert.Equal(4, Column(reloaded, "bookmark").Length)
+            Assert.Equal(4, Column(reloaded.GradingGrid, "bookmark").Length)
             Assert.False(reloaded.GridIsEmpty())
             reloaded.ClearGriddata()
             Assert.True(reloaded.GridIsEmpty())
@@ -129,12 +120,11 @@ Public Class HeaderCtlTests
             Next
             Dim grid As DataGridView = grading.GradingGrid
             events.Clear()
-            Dim bounds As Rectangle = grid.GetRowDisplayRectangle(1, False)
-            ClickAt(grid, New Point(5, bounds.Top + bounds.Height \ 2))
+            ClickRowHeader(grid, 1)
             PressKey(grid, Keys.Delete)
             Assert.Contains("delete escriptionbkmk2", events)
             Assert.True(grading.lblNotification.Visible)
-            Assert.Equal({"1", "3"}, Column(grading, "bookmark"))
+            Assert.Equal({"1", "3"}, Column(grading.GradingGrid, "bookmark"))
             Assert.Equal(Percent((200 - 4) * 100 / 200), grading.lblAccuracyValue.Text)
 
             events.Clear()

@@ -80,6 +80,23 @@ Friend Module Ui
             Application.DoEvents()
         Next
     End Sub
+
+    ''' <summary>The values of one column in a grid's rows, the new-row placeholder left out.</summary>
+    Public Function Column(ByVal grid As DataGridView, ByVal name As String) As String()
+        Return grid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(name).Value)).ToArray()
+    End Function
+
+    ''' <summary>A click in the middle of a grid's cell.</summary>
+    Public Sub ClickCell(ByVal grid As DataGridView, ByVal column As String, ByVal row As Integer)
+        Dim bounds As Rectangle = grid.GetCellDisplayRectangle(grid.Columns(column).Index, row, False)
+        ClickAt(grid, New Point(bounds.Left + 5, bounds.Top + bounds.Height \ 2))
+    End Sub
+
+    ''' <summary>A click on a grid row's header, which selects the whole row.</summary>
+    Public Sub ClickRowHeader(ByVal grid As DataGridView, ByVal row As Integer)
+        Dim bounds As Rectangle = grid.GetRowDisplayRectangle(row, False)
+        ClickAt(grid, New Point(bounds.Left + 5, bounds.Top + bounds.Height \ 2))
+    End Sub
 End Module
 
 ''' <summary>

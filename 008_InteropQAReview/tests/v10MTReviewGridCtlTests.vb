@@ -42,10 +42,6 @@ Public Class v10MTReviewGridCtlTests
         Return form
     End Function
 
-    Private Shared Function Column(ByVal review As v10MTReviewGridCtl, ByVal name As String) As String()
-        Return review.MTReviewGrid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(name).Value)).ToArray()
-    End Function
-
     <Fact>
     Public Sub TheDisplayLaysOutTheColumnsAndScoresAnEmptyGrid()
         Dim review As New v10MTReviewGridCtl(), events As New List(Of String)
@@ -72,7 +68,7 @@ Public Class v10MTReviewGridCtlTests
                 review.LoadGridXML()
                 Assert.False(review.MTReviewGrid.AllowUserToAddRows)
                 Assert.All(review.MTReviewGrid.Columns.Cast(Of DataGridViewColumn)(), Sub(c) Assert.True(c.ReadOnly))
-                Assert.Equal({"1", "2", "10"}, Column(review, "BookmarkNumber"))
+                Assert.Equal({"1", "2", "10"}, Column(review.MTReviewGrid, "BookmarkNumber"))
                 Dim before As String = IO.File.ReadAllText(file)
                 review.SaveGridXML()
                 Assert.Equal(before, IO.File.ReadAllText(file))
@@ -97,7 +93,7 @@ Public Class v10MTReviewGridCtlTests
             review.AddGridRowFromComboboxSelection("Misspelling", "recieve", "receive", "")
             Assert.Equal(Percent((40 - 3.5) * 100 / 40), review.lblAccuracyValue.Text)
             review.AddGridRowFromComboboxSelection("Not a criterion", "a", "b", "")
-            Assert.Equal({"1", "2"}, Column(review, "BookmarkNumber"))
+            Assert.Equal({"1", "2"}, Column(review.MTReviewGrid, "BookmarkNumber"))
             Assert.False(review.GridIsEmpty())
             Assert.True(review.GridHasNewItems())
             Assert.Empty(boxes.Captions)
@@ -124,8 +120,8 @@ Public Class v10MTReviewGridCtlTests
         Dim second As New v10MTReviewGridCtl(), events As New List(Of String)
         Using boxes As New MessageBoxes(), form As Form = Open(second, events, "revsmith", "3", file, False)
             second.LoadGridXML()
-            Assert.Equal({"Wrong dose", "Misspelling"}, Column(second, "MTReviewCodeDescription"))
-            Assert.Equal({"recieve", "receive"}, {Column(second, "originalText")(1), Column(second, "correctedText")(1)})
+            Assert.Equal({"Wrong dose", "Misspelling"}, Column(second.MTReviewGrid, "MTReviewCodeDescription"))
+            Assert.Equal({"recieve", "receive"}, {Column(second.MTReviewGrid, "originalText")(1), Column(second.MTReviewGrid, "correctedText")(1)})
             Assert.True(second.MTReviewGrid.Rows(1).Cells("MTReviewCodeDescription").ReadOnly)
             Assert.Equal("100%", second.lblAccuracyValue.Text)
             Assert.False(second.GridHasNewItems())
@@ -138,8 +134,8 @@ Public Class v10MTReviewGridCtlTests
         Dim review As New v10MTReviewGridCtl(), events As New List(Of String)
         Using boxes As New MessageBoxes(), form As Form = Open(review, events, "revsmith", "2", SavedReview(), False)
             review.LoadGridXML()
-            Assert.Equal({"1", "2", "10"}, Column(review, "BookmarkNumber"))
-            Assert.Equal({"name", "typo", ""}, Column(review, "Comment"))
+            Assert.Equal({"1", "2", "10"}, Column(review.MTReviewGrid, "BookmarkNumber"))
+            Assert.Equal({"name", "typo", ""}, Column(review.MTReviewGrid, "Comment"))
             Assert.Equal({True, False, False}, review.MTReviewGrid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells("Comment").ReadOnly).ToArray())
             Assert.Equal({"escriptionv10bkmk1", "escriptionv10bkmk2", "escriptionv10bkmk10", ""}, review.BookmarkList)
             Assert.Equal(Percent((40 - 3.5) * 100 / 40), review.lblAccuracyValue.Text)
@@ -185,7 +181,7 @@ Public Class v10MTReviewGridCtlTests
             events.Clear()
             review.RemoveNewMTRCEntriesFromGridAndDoc()
             Assert.Contains("delete escriptionv10bkmk11", events)
-            Assert.Equal({"1", "2", "10"}, Column(review, "BookmarkNumber"))
+            Assert.Equal({"1", "2", "10"}, Column(review.MTReviewGrid, "BookmarkNumber"))
 
             Dim saved As Boolean = review.DisableDocumentIsGradedEvent()
             events.Clear()
@@ -206,9 +202,8 @@ Public Class v10MTReviewGridCtlTests
             Dim grid As DataGridView = review.MTReviewGrid
             ' A click on the row's comment, then on its header, which selects the whole row.
             Dim clickRow = Sub(index As Integer)
-                               Dim bounds As Rectangle = grid.GetCellDisplayRectangle(grid.Columns("Comment").Index, index, False)
-                               ClickAt(grid, New Point(bounds.Left + 5, bounds.Top + bounds.Height \ 2))
-                               ClickAt(grid, New Point(5, bounds.Top + bounds.Height \ 2))
+                               ClickCell(grid, "Comment", index)
+                               ClickRowHeader(grid, index)
                            End Sub
             events.Clear()
             clickRow(1)
@@ -216,17 +211,17 @@ Public Class v10MTReviewGridCtlTests
             clickRow(0)
             PressKey(grid, Keys.Delete)
             Assert.Equal({"EditScript MT"}, boxes.Captions)
-            Assert.Equal({"1", "2", "10"}, Column(review, "BookmarkNumber"))
+            Assert.Equal({"1", "2", "10"}, Column(review.MTReviewGrid, "BookmarkNumber"))
 
             clickRow(1)
             boxes.Answer = DialogResult.No
             PressKey(grid, Keys.Delete)
             Assert.Equal(2, boxes.Captions.Count)
-            Assert.Equal({"1", "2", "10"}, Column(review, "BookmarkNumber"))
+            Assert.Equal({"1", "2", "10"}, Column(review.MTReviewGrid, "BookmarkNumber"))
             boxes.Answer = DialogResult.Yes
             PressKey(grid, Keys.Delete)
             Assert.Contains("delete escriptionv10bkmk2", events)
-            Assert.Equal({"1", "10"}, Column(review, "BookmarkNumber"))
+            Assert.Equal({"1", "10"}, Column(review.MTReviewGrid, "BookmarkNumber"))
             Assert.Equal(Percent((40 - 3) * 100 / 40), review.lblAccuracyValue.Text)
         End Using
     End Sub
