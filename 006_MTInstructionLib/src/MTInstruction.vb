@@ -108,6 +108,8 @@ Imports System.Runtime.InteropServices
         ' ReBuildInstructions uses the same name.
         Dim instructionFileP As String = DownloadsPath & "local_" & utteranceId.ToString & ".hd3"
         Try
+            ' Rows read for an earlier utterance are dropped first, so they are not built again.
+            m_InstructionDS.Clear()
             m_InstructionDS.ReadXml(instructionFileP)
             GetInstructions()
         Catch ex As Exception
@@ -173,9 +175,9 @@ Imports System.Runtime.InteropServices
         Dim bitVal As Short
         Dim criteriastr As String
         Dim Instructionrow As DataRow
-        ' The flag is cleared first, so it ends up True only if at least one instruction row
-        ' is processed.
+        ' The flags are cleared first, so each ends up True only if this build's rows make it so.
         Me.HasInstructions = False
+        Me.HasNewInstructions = False
         Try
 
             If m_InstructionDS.Tables("mtInstructionRow") Is Nothing Then
@@ -210,10 +212,10 @@ Imports System.Runtime.InteropServices
             Dim weightDV As DataView = WeightedDT.DefaultView
             weightDV.Sort = "weight"
             Dim i As Int16
-            ' Weights 1 to 7 cover every combination of the three bits. Groups come out in
-            ' ascending weight, so speaker-only instructions come first and instructions
-            ' matching all three types come last.
-            For i = 1 To 7
+            ' Weights 1 to 7 cover every combination of the three bits, and 0 takes instructions
+            ' without a known criterion. Groups come out in ascending weight, so those come
+            ' first and instructions matching all three types come last.
+            For i = 0 To 7
 
                 instructionCount = 1
                 instructionStr.Remove(0, instructionStr.Length)
@@ -233,7 +235,7 @@ Imports System.Runtime.InteropServices
                     End With
 
                 Next
-                If (instructionFormatedStr.Length > 0) Then
+                If (instructionStr.Length > 0) Then
                     instructionStr.Insert(0, "* Instructions for " & instructionFormatedStr & vbCr)
                     ' This appends to Instruction rather than replacing it, so the text
                     ' already in the property stays in front.
@@ -394,7 +396,7 @@ Imports System.Runtime.InteropServices
                 .Item("Criteria") = criteriaStr
                 .Item("instruction") = instructionRow("instructionDbradatro")
                 temphDate = CDate(instructionRow("updatedDate"))
-                .Item("instruction") = FormatLongString(instructionRow("instructionDbradatro"), True)
+                .Item("instruction") = FormatLongString(instructionRow("instructionDbradatro"), (Now() - temphDate).Days < m_NewDays)
                 newDanys = (Now() - temphDate).Days
                 ' TimeSpan.Days counts whole days only, so with the default NewDays of 3 an
                 ' instruction updated 2 days 23 hours ago is 2 days old and gets the NEW flag,

@@ -66,6 +66,32 @@ Public Class MTInstructionTests
     End Sub
 
     <Fact>
+    Public Sub ABuildOnTheSameInstanceUsesOnlyItsOwnFile()
+        Dim instruction As MTInstruction = NewInstruction(42, Dictation())
+        instruction.BuildInstructions(42)
+        Dim first As String = instruction.Instruction
+        File.WriteAllText(instruction.DownloadsPath & "local_43.hd3", "<InfoResponse><mtInstructionRow><instructionID>9</instructionID><instructionDbradatro>Only this.</instructionDbradatro><updatedDate>" & Old & "</updatedDate></mtInstructionRow>" &
+                          "<criteriaRow><instructionID>9</instructionID><criteria>workType</criteria></criteriaRow><fieldValuePair><fieldTypeID>30</fieldTypeID><value>Clinic</value></fieldValuePair></InfoResponse>")
+        instruction.BuildInstructions(43)
+        ' The text is appended to what the property held.
+        Assert.Equal(first & "* Instructions for workType : Clinic " & vbCr & vbTab & "1. Only this." & Updated(Old) & vbCr & vbCr, instruction.Instruction)
+        Assert.False(instruction.HasNewInstructions)
+    End Sub
+
+    <Fact>
+    Public Sub AnInstructionWithoutCriteriaIsListedFirst()
+        Dim instruction As MTInstruction = NewInstruction(5, "<InfoResponse>" &
+            "<mtInstructionRow><instructionID>1</instructionID><instructionDbradatro>Spell out units.</instructionDbradatro><updatedDate>" & Old & "</updatedDate></mtInstructionRow>" &
+            "<mtInstructionRow><instructionID>2</instructionID><instructionDbradatro>Always.</instructionDbradatro><updatedDate>" & Old & "</updatedDate></mtInstructionRow>" &
+            "<criteriaRow><instructionID>1</instructionID><criteria>workType</criteria></criteriaRow>" &
+            "<fieldValuePair><fieldTypeID>30</fieldTypeID><value>Discharge</value></fieldValuePair></InfoResponse>")
+        instruction.BuildInstructions(5)
+        Assert.True(instruction.HasInstructions)
+        Assert.Equal("* Instructions for " & vbCr & vbTab & "1. Always." & Updated(Old) & vbCr & vbCr &
+                     "* Instructions for workType : Discharge " & vbCr & vbTab & "1. Spell out units." & Updated(Old) & vbCr & vbCr, instruction.Instruction)
+    End Sub
+
+    <Fact>
     Public Sub OnlyRecentInstructionsAreNew()
         Dim instruction As MTInstruction = NewInstruction(7, Dictation().Replace(Recent, Old))
         instruction.BuildInstructions(7)
