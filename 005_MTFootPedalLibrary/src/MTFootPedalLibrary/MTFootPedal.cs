@@ -449,9 +449,8 @@ namespace MTFootPedalLibrary
 
         public MTFootPedal() : base()
         {
-            // Logging is switched on unconditionally here; DoLogging() and its flag file are not
-            // consulted, so every ODS call reaches the debugger.
-            m_DoLogging = true;
+            // Logging is on only while the flag file exists (see DoLogging).
+            m_DoLogging = DoLogging();
 
             ODS("MTFootPedalLibrary.MTFootPedal.New", "Constructing object");
         }
