@@ -201,7 +201,7 @@ Friend Class ErrorLogWriter
 		''' </summary>
 		Public Overrides Function ToString() As String
 			Return NodeStart("error", 1) & vbCrLf & _
-					CompleteNode("firstOccurrence", DateTime.Now.ToString("MM/dd/yyyy hh:mm:ss"), 2) & vbCrLf & _
+					CompleteNode("firstOccurrence", DateTime.Now.ToString("MM/dd/yyyy HH:mm:ss"), 2) & vbCrLf & _
 					CompleteNode("severity", m_Severity, 2) & vbCrLf & _
 					CompleteNode("displayedToUser", m_DisplayedToUser) & vbCrLf & _
 					CompleteNode("errorNumber", m_ErrorNumber, 2) & vbCrLf & _
@@ -287,8 +287,9 @@ Friend Class ErrorLogWriter
 			' Attempt to find relevant parts of the stack that make up the top of the stack trace
 			stackParts = Split(ex.StackTrace, vbCrLf, , CompareMethod.Text)
 
-			' The last line of the trace is used. A Nothing or empty trace splits to one empty
-			' string, leaving the top, line number and procedure fields empty.
+			' The first line of the trace, the frame that raised the error, is used. A Nothing or
+			' empty trace splits to one empty string, leaving the top, line number and procedure
+			' fields empty.
 			m_StackTop = ExceptionStackTop(stackParts)
 			m_LineNumber = StackTopLineNumber(m_StackTop)
 
@@ -387,7 +388,7 @@ Friend Class ErrorLogWriter
 		Private Function ExceptionStackTop(ByVal stackParts() As String) As String
 			Dim stackTop As String = ""
 			Try
-				stackTop = stackParts(stackParts.Length - 1)
+				stackTop = stackParts(0)
 			Catch ex As Exception
 				ApplicationEventLog.WriteEntry("DotNetTraceLibrary.ErrorLogWriter.StackTop" & vbTab & ex.Message)
 				stackTop = ""

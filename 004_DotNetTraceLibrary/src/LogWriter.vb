@@ -187,11 +187,15 @@ Friend Class LogWriter
         CopyData.dwData = m_NetLogType
         CopyData.cbData = message.Length
         CopyData.lpData = Marshal.AllocCoTaskMem(message.Length)
+        Marshal.FreeCoTaskMem(CopyData.lpData)
         CopyData.lpData = Marshal.StringToCoTaskMemAnsi(message)
         Dim lpData As IntPtr = Marshal.AllocCoTaskMem(Marshal.SizeOf(CopyData))
         Marshal.StructureToPtr(CopyData, lpData, True)
-        ' WM_COPYDATA with SendMessage blocks until the trace window has handled the message.
+        ' WM_COPYDATA with SendMessage blocks until the trace window has handled the message, so
+        ' both buffers can be freed once it returns.
         LogWriter.SendMessage(m_hWndGlobalTrace, WM_COPYDATA, CInt(0), lpData)
+        Marshal.FreeCoTaskMem(CopyData.lpData)
+        Marshal.FreeCoTaskMem(lpData)
     End Sub
 
 

@@ -260,16 +260,17 @@ Public Module NetLog
     Private Function GetNewLogRoot() As String
         Dim szString As String
 
-        ' Month abbreviation, day, 12-hour hour and minute, e.g. March 7 at 9:05 gives
-        ' "Mar07_0905". The form has no AM/PM, so 9:05 in the morning and evening give the same
-        ' root. The month text follows the current culture.
-        szString = Date.Now.ToString("MMMdd_hhmm")
+        ' Month abbreviation, day, 24-hour hour and minute, e.g. March 7 at 21:05 gives
+        ' "Mar07_2105". The month text follows the current culture.
+        szString = Date.Now.ToString("MMMdd_HHmm")
 
         Return szString
     End Function
 
     Private Sub WriteLogRoot(ByVal logRoot As String)
-        ' No append flag, so the file is overwritten and holds only the latest root.
+        ' No append flag, so the file is overwritten and holds only the latest root. On a first
+        ' run the folder may not exist yet.
+        IO.Directory.CreateDirectory(NetLog.AppPath)
         Dim oWriter As New IO.StreamWriter(NetLog.AppPath & "\CurrentLogRoot.txt")
         oWriter.WriteLine(logRoot)
         oWriter.Close()

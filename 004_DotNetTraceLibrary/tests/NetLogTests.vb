@@ -130,7 +130,21 @@ Public Class NetLogTests
         Assert.Matches("<errorDescription>While saving: \r?\ndisk gone", record)
         Assert.Matches("<member>ExceptionRecord\s*</member>", record)
         Assert.Contains("While saving:", File.ReadAllText(Path.Combine(Folder, "Logs", "root.log")))
+
+        ' A trace as Windows writes it: the record names the innermost frame.
+        NetLog.GlobalErrorsLog("App.Form1.Save", "", New WindowsTraceException(), NetLog.ERROR_SEVERITY_TYPE.Error, False)
+        record = File.ReadAllText(Path.Combine(Folder, "Errors", "rootError.log"))
+        Assert.Matches("<module>Orders\s*</module>\s*<member>Save\s*</member>\s*<lineNumber>12\s*</lineNumber>", record)
     End Sub
+
+    Private Class WindowsTraceException
+        Inherits Exception
+        Public Overrides ReadOnly Property StackTrace As String
+            Get
+                Return "   at App.Orders.Save() in C:\src\Orders.vb:line 12" & vbCrLf & "   at App.Form1.Button1_Click() in C:\src\Form1.vb:line 40"
+            End Get
+        End Property
+    End Class
 
     <Fact>
     Public Sub TheFirstInitWins()
@@ -160,8 +174,8 @@ Public Class NetLogTests
     <Fact>
     Public Sub TheParameterlessInitSavesANewRootWhenNoneIsSaved()
         Dim dir As String = NewFolder()
+        ' A first run: the editor's folder does not exist yet.
         Dim appPath As String = Path.Combine(dir, "bradaTro", "EditScriptMTV10")
-        Directory.CreateDirectory(appPath)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", dir)
         InOwnDomain(appPath, AddressOf TraceWithoutInit)
         Dim root As String = File.ReadAllLines(Path.Combine(appPath, "CurrentLogRoot.txt")).Single()
