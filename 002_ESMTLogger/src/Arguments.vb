@@ -72,7 +72,7 @@ Public Class Arguments
     Private Function DefaultArgValue(ByVal argName As String) As String
         Select Case argName
             Case "LOGROOT"
-                Return Date.Now.ToString("MMMdd_hhmm")
+                Return Date.Now.ToString("MMMdd_HHmm")
             Case "APPPATH"
                 Return Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\bradaTro\EditScriptMTV10"
             Case "APPNAME"

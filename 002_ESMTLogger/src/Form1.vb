@@ -9,7 +9,7 @@ Public Class Form1
     <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential)> Private Structure CopyDataStruct
         Public dwData As IntPtr
         Public cbData As Integer
-        Public lpData As Integer
+        Public lpData As IntPtr
     End Structure
     Private m_DetailLog As MessageQueue
     Private m_SummaryLog As MessageQueue
@@ -55,7 +55,7 @@ Public Class Form1
     Private Sub QueueData(ByVal cds As CopyDataStruct, ByVal formatAsXML As String)
         If cds.cbData > 0 Then
             Dim msg As String
-            msg = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(New IntPtr(cds.lpData), cds.cbData)
+            msg = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(cds.lpData, cds.cbData)
             If formatAsXML = "1" Then
                 Try
                     Dim xmlData As String

@@ -72,14 +72,14 @@ Public Class MessageQueue
                 Next
 
                 ' Clearing inside the lock puts each line in exactly one flush. The file write
-                ' runs after the lock, so adders never wait on disk I/O. If that write fails, the
-                ' cleared lines are not queued again.
+                ' runs inside the lock too, so two flushes never open the file at once and their
+                ' lines stay in order. If that write fails, the cleared lines are not queued again.
                 m_MessageArray.Clear()
 
                 m_TotalMessageLength = 0
-            End SyncLock
 
-            WriteToDisk(messageBuffer, m_LogPath)
+                WriteToDisk(messageBuffer, m_LogPath)
+            End SyncLock
         Catch ex As Exception
             ApplicationEventLog.WriteEntry(NetLog.ErrorMessage(ex))
         End Try
@@ -93,12 +93,13 @@ Public Class MessageQueue
             Try
                 SyncLock m_MessageArray
                     ' Thread-safe error logging
-                    Dim errorLog As New StreamWriter(m_LogPath, True)
-                    With errorLog
-                        .Write(errorString)
-                        .Flush()
-                        .Close()
-                    End With
+                    Using errorLog As New StreamWriter(m_LogPath, True)
+                        With errorLog
+                            .Write(errorString)
+                            .Flush()
+                            .Close()
+                        End With
+                    End Using
                 End SyncLock
             Catch ex As Exception
                 ApplicationEventLog.WriteEntry("MessageQueue.LogError encountered an error writing the following string: " & errorString & ControlChars.CrLf & "The error encountered was: " & ControlChars.CrLf & NetLog.ErrorMessage(ex))
@@ -112,13 +113,14 @@ Public Class MessageQueue
         Try
             ' An empty buffer skips opening the file, so an empty flush creates no file.
             If writeString.Length > 0 Then
-                Dim memWriter As New StreamWriter(filePath, True)
+                Using memWriter As New StreamWriter(filePath, True)
 
-                With memWriter
-                    .Write(writeString)
-                    .Flush()
-                    .Close()
-                End With
+                    With memWriter
+                        .Write(writeString)
+                        .Flush()
+                        .Close()
+                    End With
+                End Using
             End If
 
         Catch ex As Exception

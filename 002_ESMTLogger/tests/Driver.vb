@@ -11,25 +11,14 @@ Public Module Driver
     Private Const WM_COPYDATA As Integer = &H4A
     Private Const ESMT_NOTIFYPROCMON As Integer = 1024 + 1
 
-    ' Form1's COPYDATASTRUCT keeps lpData in 32 bits, so the texts are placed below 4 GB: in one
-    ' block asked for at a low hint address (MAP_32BIT exists only on x86-64), each text at its
-    ' own offset.
-    <DllImport("libc")>
-    Private Function mmap(ByVal addr As IntPtr, ByVal length As IntPtr, ByVal prot As Integer, ByVal flags As Integer, ByVal fd As Integer, ByVal offset As IntPtr) As IntPtr
-    End Function
-    Private Const PROT_READ_WRITE As Integer = 3
-    Private Const MAP_PRIVATE_ANONYMOUS As Integer = &H2 Or &H20
-    Private Const BLOCK_SIZE As Integer = 65536
-    Private ReadOnly m_Block As IntPtr = LowBlock()
-    Private m_Used As Integer
-
-    Private Function LowBlock() As IntPtr
-        Dim block As IntPtr = mmap(New IntPtr(&H10000000), New IntPtr(BLOCK_SIZE), PROT_READ_WRITE, MAP_PRIVATE_ANONYMOUS, -1, IntPtr.Zero)
-        If block.ToInt64() = -1 OrElse block.ToInt64() + BLOCK_SIZE > UInteger.MaxValue Then
-            Throw New InvalidOperationException("no memory below 4 GB for the messages' texts")
-        End If
-        Return block
-    End Function
+    ' COPYDATASTRUCT as Windows lays it out: lpData is pointer-sized, so in a 64-bit process it
+    ' starts at offset 16 and the text may lie above 4 GB.
+    <StructLayout(LayoutKind.Sequential)>
+    Private Structure CopyData
+        Public dwData As IntPtr
+        Public cbData As Integer
+        Public lpData As IntPtr
+    End Structure
 
     Public Sub Main(ByVal args() As String)
         Dim form As New ESMTLogger.Form1()
@@ -59,14 +48,10 @@ Public Module Driver
 
     Private Sub Send(ByVal form As Form, ByVal logType As Integer, ByVal text As String, ByVal wParam As Integer)
         Dim bytes() As Byte = System.Text.Encoding.Default.GetBytes(text)
-        Dim data As IntPtr = m_Block + m_Used
-        m_Used += bytes.Length + 1
-        Marshal.Copy(bytes, 0, data, bytes.Length)
-        ' COPYDATASTRUCT: dwData (pointer size), cbData (32 bits), lpData (32 bits).
-        Dim cds As IntPtr = Marshal.AllocHGlobal(IntPtr.Size + 8)
-        Marshal.WriteIntPtr(cds, New IntPtr(logType))
-        Marshal.WriteInt32(cds, IntPtr.Size, bytes.Length)
-        Marshal.WriteInt32(cds, IntPtr.Size + 4, data.ToInt32())
+        Dim data As New CopyData With {.dwData = New IntPtr(logType), .cbData = bytes.Length, .lpData = Marshal.AllocHGlobal(bytes.Length)}
+        Marshal.Copy(bytes, 0, data.lpData, bytes.Length)
+        Dim cds As IntPtr = Marshal.AllocHGlobal(Marshal.SizeOf(data))
+        Marshal.StructureToPtr(data, cds, False)
         Deliver(form, Message.Create(form.Handle, WM_COPYDATA, New IntPtr(wParam), cds))
     End Sub
 

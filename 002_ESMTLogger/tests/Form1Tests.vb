@@ -22,8 +22,9 @@ Public Class Form1Tests
             start.EnvironmentVariables("XDG_CONFIG_HOME") = Folder
             start.EnvironmentVariables("APPDATA") = Folder
             Using driver As Process = Process.Start(start)
+                ' A driver stopped by a message box is ended; its output is only a few lines.
+                If Not driver.WaitForExit(60000) Then driver.Kill()
                 Output = driver.StandardOutput.ReadToEnd()
-                driver.WaitForExit()
             End Using
         End Sub
 
