@@ -189,8 +189,9 @@ Public Class AllServletURL
                     GetAllServletURLs()
 
                 End If
-                ''this should only get called when first time is called
-                If Me.m_FilteredRealmTable Is Nothing Then
+                ' Built on the first call, and again for another realm or after a refresh. The
+                ' filtered table is named after its realm.
+                If Me.m_FilteredRealmTable Is Nothing OrElse Me.m_FilteredRealmTable.TableName <> realmName.ToString Then
                     NetLog.GlobalTrace("SelreNix.AllServletURL.GetNextUrl", " m_FilteredRealmTable Is Nothing  : this should only happen the first time", , True)
                     Dim objView As New DataView
                     ' A file without an InfoServer table makes this Nothing. The resulting
@@ -199,7 +200,8 @@ Public Class AllServletURL
                     ' The enum name is compared with the text in the realm column, which is the
                     ' same text RefreshListFromXML writes.
                     objView.RowFilter = "realm = '" & realmName.ToString & "'"
-                    Me.m_FilteredRealmTable = objView.ToTable
+                    Me.m_FilteredRealmTable = objView.ToTable(realmName.ToString)
+                    Me.m_CurrentRowIndex = 0
                 End If
 
                 NetLog.GlobalTrace("SelreNix.AllServletURL.GetNextUrl", "currentIndex " & Me.m_CurrentRowIndex.ToString, , True)
@@ -335,7 +337,7 @@ Public Class AllServletURL
             Catch ex As Exception
                 NetLog.GlobalErrorsLog("SelreNix.AllServletURL.RefreshListFromXML", ex)
             End Try
-            NetLog.GlobalTrace("SelreNix.AllServletURL.RefreshListFromXML", "aDs Table count " & AllServletDS.Tables.Count.ToString, , True)
+            If AllServletDS IsNot Nothing Then NetLog.GlobalTrace("SelreNix.AllServletURL.RefreshListFromXML", "aDs Table count " & AllServletDS.Tables.Count.ToString, , True)
             ' An empty DataSet from a missing file is replaced by the empty InfoServer schema, so
             ' the filter and merge below find the realm and infoServerURL columns.
             If AllServletDS Is Nothing OrElse AllServletDS.Tables.Count < 1 Then
@@ -403,10 +405,10 @@ Public Class AllServletURL
             Else
                 NetLog.GlobalTrace("SelreNix.AllServletURL.RefreshListFromXML", "FilePath.AllServletURLPath does not exist", , True)
             End If
-            ' Only the rotation index restarts. m_FilteredRealmTable is assigned only in
-            ' GetNextUrl when it is Nothing, so this instance keeps serving its earlier filtered
-            ' rows.
+            ' The rotation restarts, and GetNextUrl reads the rewritten file again.
             Me.m_CurrentRowIndex = 0
+            Me.m_FilteredRealmTable = Nothing
+            Me.m_AllServletDataset.Tables.Clear()
             Me.ListRefreshed = True
         Catch ex As Exception
             NetLog.GlobalErrorsLog("SelreNix.AllServletURL.RefreshListFromXML", NetLog.ErrorMessage(ex))
@@ -415,19 +417,16 @@ Public Class AllServletURL
     End Sub
 
     ''' <summary>
-    ''' Writes one table per Realm member, named after the member, each with a single infoServerURL
-    ''' column.
+    ''' Writes the settings file's URLs of each Realm member as InfoServer rows with their realm,
+    ''' the list that GetNextUrl and RefreshListFromXML read.
     ''' </summary>
     Public Sub TransferIniToXML()
         Try
-            m_AllServletDataset.Tables.Add(Me.CreateTable(Realm.ProdURL))
-            m_AllServletDataset.Tables(Realm.ProdURL.ToString).Columns.Add("infoServerURL")
+            m_AllServletDataset = CreateInfoResponseDataset()
             Me.AddRows(CStr(Realm.ProdURL))
-            m_AllServletDataset.Tables.Add(Me.CreateTable(Realm.devURL))
-            m_AllServletDataset.Tables(Realm.devURL.ToString).Columns.Add("infoServerURL")
             Me.AddRows(CStr(Realm.devURL))
             m_AllServletDataset.WriteXml(Me.FilePath.AllServletURLPath)
-            m_AllServletDataset.WriteXmlSchema("C:\All_schema.xml")
+            m_AllServletDataset.WriteXmlSchema(Me.FilePath.AppPath & "All_schema.xml")
         Catch ex As Exception
             NetLog.GlobalErrorsLog("SelreNix.AllServletURL.TransferIniToXML", NetLog.ErrorMessage(ex))
         End Try
@@ -444,17 +443,17 @@ Public Class AllServletURL
     End Function
     Private Sub AddRows(ByVal serverName As String)
         ' serverName carries the enum's numeric value as text, since CStr of a Realm gives the
-        ' number and not the name. It is turned back into a Realm here to find the table named
-        ' after the member.
+        ' number and not the name. It is turned back into a Realm here for the realm column.
         Dim urlArray() As String = Me.GetURLs(CInt(serverName))
         Try
             Dim tableName As String = CType(CInt(serverName), Realm).ToString
             Dim url As String
             Dim urlRow As DataRow
             For Each url In urlArray
-                urlRow = Me.m_AllServletDataset.Tables(tableName).NewRow
+                urlRow = Me.m_AllServletDataset.Tables(Me.FilePath.InfoServerTableName).NewRow
                 urlRow("infoServerURL") = url
-                Me.m_AllServletDataset.Tables(tableName).Rows.Add(urlRow)
+                urlRow("realm") = tableName
+                Me.m_AllServletDataset.Tables(Me.FilePath.InfoServerTableName).Rows.Add(urlRow)
             Next url
         Catch ex As Exception
             NetLog.GlobalErrorsLog("SelreNix.AllServletURL.AddRows", NetLog.ErrorMessage(ex))
@@ -496,6 +495,8 @@ Public Class AllServletURL
         Catch ex As Exception
             NetLog.GlobalErrorsLog("SelreNix.AllServletURL.getUrlList", NetLog.ErrorMessage(ex))
             Return col
+        Finally
+            streamReader.Close()
         End Try
     End Function
     Private Function GetURLs(ByVal serverName As Realm) As String()
@@ -509,7 +510,7 @@ Public Class AllServletURL
         Try
 
 
-            ReDim urls(urlCollection.Count)
+            ReDim urls(urlCollection.Count - 1)
             For Each url In urlCollection
                 urls(count) = url
                 count = count + 1

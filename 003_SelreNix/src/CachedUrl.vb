@@ -203,13 +203,7 @@ Public Class CachedUrl
                 Return CurrentDatabaseURL
             End If
 
-            If Not m_FilePaths.IsValidRealm(realmName) Then
-                MsgBox(realmName & " is not valid realm")
-            End If
-
-            If Not CachedDateSetExists() Then
-                InitializeCache()
-            End If
+            ' GetCachedRows checks the realm and loads the cache.
             cachedRows = GetCachedRows(realmName, institution)
 
             GlobalTrace("SelreNix.CachedUrl.GetURLFromCache", "filtering on REalm " & realmName & " institution " & institution & " < ")
@@ -228,12 +222,13 @@ Public Class CachedUrl
                 Else
                     GlobalTrace("SelreNix.CachedUrl.GetURLFromCache", cachedRows.Length.ToString & " Rows returned")
                     m_CachedURLExists = True
-                    'You must set this or you will get into a loop.. call Response.Redirect(ss) doesn't clear vriables and so you will
-                    'forever get into a loop resolving the tempate
-                    RetrievedURL = True
                     m_RealTimePath = cachedRows(0).Item("RealTimePath")
                     m_RealTimeTemplateChooser = cachedRows(0).Item("RealTimeTemplateChooser")
                     m_CurrentDatabaseURL = cachedRows(0).Item("databaseURL")
+                    'You must set this or you will get into a loop.. call Response.Redirect(ss) doesn't clear vriables and so you will
+                    'forever get into a loop resolving the tempate. It is set once the row's cells have been read, so a row that
+                    'fails to read leaves later lookups reading the cache.
+                    RetrievedURL = True
                     ' locationID, urlStem, directoryName and institutionID are each guarded
                     ' separately. A row from an older file that lacks one of these columns still
                     ' resolves, and the field just keeps its previous value.
@@ -348,7 +343,8 @@ Public Class CachedUrl
         Try
 
             If Trim(realmName).Length = 0 Or Trim(institution).Length = 0 Then Exit Sub
-            removelist = New Integer(0) {}
+            ' -1 until a row of this realm and institution is found.
+            removelist = New Integer(0) {-1}
             index = 0
             GlobalTrace("SelreNix.CachedUrl.PutURLInCache", "Changed ?--? ")
             ' The existence check goes through GetURLFromCache. A hit therefore also loads this
@@ -369,7 +365,7 @@ Public Class CachedUrl
                 ' A failed removal is only traced, so the new row is still added and the file
                 ' still rewritten.
                 Try
-                    If UrlCacheDataset.Tables(m_URLTableName).Rows.Count > 0 Then
+                    If UrlCacheDataset.Tables(m_URLTableName).Rows.Count > 0 And removelist(0) >= 0 Then
                         UrlCacheDataset.Tables(m_URLTableName).Rows.RemoveAt(removelist(0))
                     End If
                 Catch ex As Exception

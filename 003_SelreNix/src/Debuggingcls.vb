@@ -349,6 +349,8 @@ Public Class Debuggingcls
             End If
             Return DebugDS
         Catch ex As Exception
+            ' A file that could not be read is read again on the next use.
+            DebugDS = Nothing
             NetLog.GlobalErrorsLog("SelreNix.Debuggingcls.GetDebugDataset", NetLog.ErrorMessage(ex))
         End Try
     End Function
@@ -468,7 +470,8 @@ Public Class Debuggingcls
             End Try
         End Get
         Set(ByVal value As Integer)
-            Me.m_InfoSErverCnt = value
+            ' As with the institution setters, this sets the default written to a new file.
+            Me.m_debuggingDefaultValues(EDebugFields.InfoServerCnt) = value
         End Set
     End Property
     ''' <summary>

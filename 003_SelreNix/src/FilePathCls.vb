@@ -137,9 +137,8 @@ Public Class FilePathCls
                 Exit Function
             End If
         End If
-        ' ReDim takes the upper bound, so the array has one slot more than there are tables and
-        ' the last slot stays Nothing. Two tables give three slots; no tables give one.
-        ReDim names(ds.Tables.Count)
+        ' ReDim takes the upper bound, so two tables give two slots and no tables none.
+        ReDim names(ds.Tables.Count - 1)
 
         Dim I As Integer
 
@@ -166,7 +165,7 @@ Public Class FilePathCls
                 Return uValues
 
             End If
-            uValues = GetUniqueValues(ds, "name", tableName)
+            uValues = GetUniqueValues(ds, columName, tableName)
             If uValues IsNot Nothing Then
                 Return uValues
             End If

@@ -32,6 +32,9 @@ Public Class AllServletURLTests
         Assert.True(servlets.ReachedLastRow(""))
         ' The last row is handed out again until the list is refreshed.
         Assert.Equal("https://b", servlets.GetNextUrl(Realm.ProdURL))
+        ' Another realm is served from its own rows.
+        Assert.Equal("https://c", servlets.GetNextUrl(Realm.devURL))
+        Assert.True(servlets.ReachedLastRow(""))
     End Sub
 
     <Fact>
@@ -46,6 +49,20 @@ Public Class AllServletURLTests
         Assert.True(servlets.ListRefreshed)
         Assert.Equal({"https://d", "https://e"}, UrlsOf(file, "devURL"))
         Assert.Equal({"https://a", "https://b"}, UrlsOf(file, "ProdURL"))
+        Assert.Equal("https://d", servlets.GetNextUrl(Realm.devURL))
+        Assert.Equal("https://e", servlets.GetNextUrl(Realm.devURL))
+    End Sub
+
+    <Fact>
+    Public Sub RefreshListFromXMLReplacesAListFileThatCannotBeRead()
+        Dim dir As String = NewAppFolder()
+        Dim file As String = Path.Combine(dir, "InfoServersURL.xml")
+        IO.File.WriteAllText(file, "<InfoServers><InfoServer>")
+        Dim servlets As AllServletURL = NewServlets(dir)
+        servlets.CurrentRealm = "devURL"
+        servlets.RefreshListFromXML("<InfoResponse><InfoServer><index>1</index><infoServerURL>https://d</infoServerURL></InfoServer></InfoResponse>")
+        Assert.True(servlets.ListRefreshed)
+        Assert.Equal({"https://d"}, UrlsOf(file, "devURL"))
     End Sub
 
     <Fact>
@@ -66,11 +83,10 @@ Public Class AllServletURLTests
         File.WriteAllLines(Path.Combine(dir, "EditScriptClient.ini"),
             {"[Servers]", "ProdURL1=https://p1", "devURL1=https://d1", "ProdURL2=https://p2", "Timeout=30"})
         NewServlets(dir).TransferIniToXML()
-        Dim ds As New DataSet()
-        ds.ReadXml(Path.Combine(dir, "InfoServersURL.xml"))
-        Dim urls = Function(table As String) ds.Tables(table).Rows.Cast(Of DataRow)().Where(Function(r) Not r.IsNull("infoServerURL")).Select(Function(r) CStr(r("infoServerURL"))).ToArray()
-        Assert.Equal({"https://p1", "https://p2"}, urls("ProdURL"))
-        Assert.Equal({"https://d1"}, urls("devURL"))
+        Dim list As String = Path.Combine(dir, "InfoServersURL.xml")
+        Assert.Equal({"https://p1", "https://p2"}, UrlsOf(list, "ProdURL"))
+        Assert.Equal({"https://d1"}, UrlsOf(list, "devURL"))
+        Assert.Equal("https://p1", NewServlets(dir).GetNextUrl(Realm.ProdURL))
     End Sub
 
     <Fact>

@@ -52,6 +52,49 @@ Public Class CachedUrlTests
     End Sub
 
     <Fact>
+    Public Sub APutAfterALookupOfAnotherEntryKeepsThatEntry()
+        Dim dir As String = NewAppFolder()
+        NewCache(dir).PutURLInCache("ProdURL", "North", "https://north", "c", "p", "1", "N", "2", "s")
+        Dim cache As CachedUrl = NewCache(dir)
+        Assert.Equal("https://north", cache.GetURLFromCache("ProdURL", "North"))
+        cache.PutURLInCache("devURL", "South", "https://south", "c", "p", "1", "S", "2", "s")
+        Assert.Equal("https://north", NewCache(dir).GetURLFromCache("ProdURL", "North"))
+        Assert.Equal("https://south", NewCache(dir).GetURLFromCache("devURL", "South"))
+    End Sub
+
+    <Fact>
+    Public Sub ARowThatCannotBeReadLeavesLaterLookupsReadingTheCache()
+        Dim dir As String = NewAppFolder()
+        NewCache(dir).PutURLInCache("ProdURL", "North", "https://north", "c", "p", "1", "N", "2", "s")
+        NewCache(dir).PutURLInCache("ProdURL", "South", "https://south", "c", "p", "1", "S", "2", "s")
+        Dim file As String = Path.Combine(dir, "InstitutionUrl.xml")
+        Dim saved As New DataSet()
+        saved.ReadXml(file)
+        saved.Tables("DatabaseURLs").Select("institution = 'South'")(0)("RealTimePath") = DBNull.Value
+        saved.WriteXml(file)
+        Dim cache As CachedUrl = NewCache(dir)
+        Assert.Equal("", cache.GetURLFromCache("ProdURL", "South"))
+        Assert.Equal("https://north", cache.GetURLFromCache("ProdURL", "North"))
+    End Sub
+
+    <Fact>
+    Public Sub AnUnknownRealmIsReportedOnceALookup()
+        Dim cache As CachedUrl = NewCache(NewAppFolder())
+        Dim boxes As New List(Of String)
+        Using timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       For Each box As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                           boxes.Add(box.Controls.OfType(Of Label)().Select(Function(l) l.Text).FirstOrDefault())
+                                           box.Close()
+                                       Next
+                                   End Sub
+            timer.Start()
+            Assert.Equal("", cache.GetURLFromCache("TestURL", "North"))
+        End Using
+        Assert.Single(boxes)
+    End Sub
+
+    <Fact>
     Public Sub ABlankRealmOrInstitutionWritesNothing()
         Dim dir As String = NewAppFolder()
         NewCache(dir).PutURLInCache(" ", "North", "https://x", "c", "p", "1", "N", "2", "s")
