@@ -157,8 +157,8 @@ End Sub
                         For Each row As DataRow In pendingCriteriaData.Tables(PENDINGCRITERIA_TABLE).Rows
                             ' The comparison ignores case, so "Custom" and "CUSTOM" rows are kept
                             ' too. Rows of any other type are skipped.
-                            If String.Compare(CType(row.Item(PENDINGREASONCRITERIA_PENDINGCRITERIATYPE_COLUMN), String), PENDINGREASONCRITERIA_PENDINGCRITERIATYPE_CUSTOM, True) = 0 Then
-                                Me.m_Descriptionlist.Add(CType(row.Item(PENDINGREASONCRITERIA_PENDINGREASONDESCRIPTION_COLUMN), String))
+                            If String.Compare(row.Item(PENDINGREASONCRITERIA_PENDINGCRITERIATYPE_COLUMN).ToString(), PENDINGREASONCRITERIA_PENDINGCRITERIATYPE_CUSTOM, True) = 0 Then
+                                Me.m_Descriptionlist.Add(row.Item(PENDINGREASONCRITERIA_PENDINGREASONDESCRIPTION_COLUMN).ToString())
                             End If
                         Next
                     Else

@@ -556,7 +556,8 @@ Public Class HeaderCtl
 			End If
 
 			'assign a bookmark or update existing bookmark and severity and deductions cells to match the description found in the hidden field
-			If TypeOf (GradingGrid.CurrentRow.Cells("bookmark").Value) Is System.DBNull Then
+			' A row whose description was cleared has an empty bookmark, and gets a new one too.
+			If TypeOf (GradingGrid.CurrentRow.Cells("bookmark").Value) Is System.DBNull OrElse CStr(GradingGrid.CurrentRow.Cells("bookmark").Value) = "" Then
 				'assign a new row id number
 				RowID += 1
 				GradingGrid.CurrentRow.Cells("bookmark").Value = RowID ' causes a bookmark to be made automatically
@@ -720,9 +721,9 @@ Public Class HeaderCtl
 
 				'remove reviewScore node and updateScoreDisplay
 				If xmlDoc.ChildNodes.Count > 0 Then	'xml document has child elements
-					'if first element has children and the second element is reviewScore then remove reviewScore node and save the qag file
-					If xmlDoc.ChildNodes(0).HasChildNodes = True AndAlso xmlDoc.ChildNodes(1).ChildNodes(0).Name = "reviewScore" Then
-						xmlDoc.ChildNodes(1).RemoveChild(xmlDoc.ChildNodes(1).ChildNodes(0))
+					'if the root element has children and the first is reviewScore then remove reviewScore node and save the qag file
+					If xmlDoc.DocumentElement.HasChildNodes = True AndAlso xmlDoc.DocumentElement.ChildNodes(0).Name = "reviewScore" Then
+						xmlDoc.DocumentElement.RemoveChild(xmlDoc.DocumentElement.ChildNodes(0))
 						xmlDoc.Save(GradesXMLFile)
 					End If
 				End If
@@ -755,6 +756,7 @@ Public Class HeaderCtl
 			End If
 
 		Catch ex As Exception
+			IgnoreRowFocus = False
 			GlobalErrorsLog("InteropQAReview.HeaderCtl.LoadGridXML", NetLog.ErrorMessage(ex), ERROR_SEVERITY_TYPE.Medium, True)
 		End Try
 
@@ -800,9 +802,9 @@ Public Class HeaderCtl
 				For idx As Integer = 0 To m_GridSet.Tables(0).Rows.Count - 1
 					' The bookmark strings are compared to the Integer numerically through late
 					' binding, so "10" beats 9. Example: loaded bookmarks 1, 2 and 7 leave RowID
-					' at 7, and the next row gets 8. A row whose bookmark is not numeric ends the
-					' scan inside the Try, keeping the largest value found so far.
-					If m_GridSet.Tables(0).Rows(idx)("bookmark") > RowID Then
+					' at 7, and the next row gets 8. A row whose bookmark is not numeric, such as
+					' a cleared row's empty one, is skipped.
+					If IsNumeric(m_GridSet.Tables(0).Rows(idx)("bookmark")) AndAlso m_GridSet.Tables(0).Rows(idx)("bookmark") > RowID Then
 						RowID = m_GridSet.Tables(0).Rows(idx)("bookmark")
 					End If
 				Next

@@ -1026,10 +1026,10 @@ Partial Public Class v10MTReviewGridCtl
             Next
 
             'Create the MT Review data file and save it as XML.
-            Using outputStreamWriter As StreamWriter = New StreamWriter(m_MTReviewXMLFile, False, System.Text.Encoding.ASCII)
+            Using outputStreamWriter As StreamWriter = New StreamWriter(m_MTReviewXMLFile, False, New System.Text.UTF8Encoding(False))
                 ' The existing file is replaced, not appended to, because of the False argument.
                 ' The declaration is written by hand ahead of the dataset content, and the text is
-                ' ASCII; ReplaceXMLNullValues rewrites the file with the same encoding.
+                ' UTF-8, XML's default; ReplaceXMLNullValues rewrites the file with the same encoding.
                 outputStreamWriter.WriteLine("<?xml version=""1.0"" standalone=""yes""?>")
 
                 dataSet.WriteXml(outputStreamWriter)
@@ -1097,8 +1097,8 @@ Partial Public Class v10MTReviewGridCtl
             ' Loop through the QAGradingFile.xml file table and load it into the MT Grading grid.
             For Each dataRow In rowCollection
                 ' m_IgnoreRowFocus, set above, keeps Rows.Add and the later current-cell changes
-                ' from raising RowFocus for every loaded row. It is cleared only on the successful
-                ' path at the end of this method.
+                ' from raising RowFocus for every loaded row. It is cleared at the end of this
+                ' method, and in the catch when the load fails.
                 Dim rowIndex As Integer = MTReviewGrid.Rows.Add()
                 dataGridRow = MTReviewGrid.Rows.Item(rowIndex)
 
@@ -1123,8 +1123,6 @@ Partial Public Class v10MTReviewGridCtl
             If (MTReviewGrid.Rows.Count > 0) And Not ((MTReviewGrid.CurrentCell IsNot Nothing) AndAlso (MTReviewGrid.CurrentCell.RowIndex = 0)) Then
                 MTReviewGrid.CurrentCell = MTReviewGrid.Rows(0).Cells(MTREVIEWGRID_MTREVIEWCODEDESCRIPTION_COLUMN)
             End If
-            WriteProtectOldRows()
-
             'Update the control because we have made a big change to it
             MTReviewGrid.Update()
             If (MTReviewGrid.Rows.Count > 0) Then
@@ -1154,6 +1152,8 @@ Partial Public Class v10MTReviewGridCtl
 
             'Set the top of the loaded rows to avoid writeprotection collisions in RDR Correction Mode.
             m_FirstNewRowID = m_LastUsedRowID + 1
+            ' Runs once the boundary is set, which RDR correction mode locks rows by.
+            WriteProtectOldRows()
 
             'Update the accuracy display depending on the mode.
             If Not IsNothing(m_MTReviewCriteria) Then
@@ -1203,6 +1203,7 @@ Partial Public Class v10MTReviewGridCtl
             NetLog.GlobalTrace("InteropQAReview.v10MTReviewGridCtl.LoadGridXML", "Finished Loading qag file: " + m_MTReviewXMLFile, NetLog.TRACE_LEVEL.TRACE_L2, True, False, NetLog.LOG_ENTRY_TYPE.INFORMATION)
         Catch ex As Exception
             EnableDocumentIsGradedEvent(eventStatus)
+            m_IgnoreRowFocus = False
             NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.LoadGridXML", NetLog.ErrorMessage(ex), NetLog.ERROR_SEVERITY_TYPE.CRITICAL, True)
         End Try
 
@@ -1262,11 +1263,10 @@ Partial Public Class v10MTReviewGridCtl
             ' becomes empty, including a comment that was typed as null. Elements written in the
             ' self-closing form are untouched.
             fileContents = Replace(fileContents, ">null<", "><")
-            ' The file is overwritten in place before it is read, using ASCII like SaveGridXML.
-            ' Encoding.ASCII replaces characters outside ASCII with '?', so such text does not
-            ' survive this rewrite or a save. If reading or writing fails, the error is logged and
-            ' LoadGridXML reads the file as it was.
-            My.Computer.FileSystem.WriteAllText(filename, fileContents, False, System.Text.Encoding.ASCII)
+            ' The file is overwritten in place before it is read, in UTF-8 like SaveGridXML. If
+            ' reading or writing fails, the error is logged and LoadGridXML reads the file as it
+            ' was.
+            My.Computer.FileSystem.WriteAllText(filename, fileContents, False, New System.Text.UTF8Encoding(False))
 
         Catch ex As Exception
             NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.ReplaceXMLNullValues", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, False)

@@ -16,7 +16,7 @@ Public Class HeaderCtlTests
                        Saved(1, "Patient's name wrong", "Major", "1", "name") & "</InfoResponse>")
     End Function
 
-    Private Shared Function Saved(ByVal bookmark As Integer, ByVal description As String, ByVal severity As String, ByVal deduction As String, ByVal comment As String) As String
+    Private Shared Function Saved(ByVal bookmark As String, ByVal description As String, ByVal severity As String, ByVal deduction As String, ByVal comment As String) As String
         Return "<error><errorDescription>" & description & "</errorDescription><severityDescription>" & severity & "</severityDescription>" &
                "<deduction>" & deduction & "</deduction><comment>" & comment & "</comment><bookmark>" & bookmark & "</bookmark>" &
                "<errorCriteriaID>1</errorCriteriaID><bookmarkRoot>escriptionbkmk</bookmarkRoot></error>"
@@ -72,6 +72,18 @@ Public Class HeaderCtlTests
             Assert.Equal({"Patient's name wrong", "Major", "1", "13"},
                          {"description", "severityDescription", "deduction", "errorCriteriaID"}.Select(Function(c) CStr(grid.Rows(0).Cells(c).Value)).ToArray())
             Assert.Equal(Percent((200 - 1.5) * 100 / 200), grading.lblAccuracyValue.Text)
+
+            ' A description cleared and then chosen again gives the row a new bookmark number.
+            For Each description As String In {"", "Wrong dose"}
+                ClickCell(grid, "description", 1)
+                PressKey(grid, Keys.F2)
+                combo = CType(grid.EditingControl, ComboBox)
+                combo.SelectedIndex = combo.Items.IndexOf(description)
+                combo.Text = description
+                PressKey(combo, Keys.Enter)
+            Next
+            Assert.Equal({"1", "3"}, Column(grid, "bookmark"))
+            Assert.DoesNotContain(events, Function(e) e.StartsWith("update  "))
             Assert.Equal(errors, ErrorLog())
             Assert.Empty(boxes.Captions)
         End Using
@@ -107,6 +119,19 @@ Public Class HeaderCtlTests
             reloaded.ClearGriddata()
             Assert.True(reloaded.GridIsEmpty())
             Assert.Equal("100%", reloaded.lblAccuracyValue.Text)
+            Assert.Empty(boxes.Captions)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NumberingGoesOnPastAClearedRow()
+        Dim grading As New HeaderCtl(), events As New List(Of String)
+        Using boxes As New MessageBoxes(), form As Form = Open(grading, events, 0)
+            grading.GradesXMLFile = NewFile("<?xml version=""1.0""?><InfoResponse>" & Saved(1, "Misspelling", "Minor", "0.5", "") & Saved("", "", "", "", "") &
+                                            Saved(5, "Wrong dose", "Critical", "3", "") & "</InfoResponse>")
+            grading.LoadGridXML()
+            grading.AddGridRowFromComboboxSelection("Misspelling")
+            Assert.Contains("create escriptionbkmk6 [6 - Misspelling (0.5)]", events)
             Assert.Empty(boxes.Captions)
         End Using
     End Sub

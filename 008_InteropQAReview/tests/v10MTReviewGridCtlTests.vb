@@ -106,7 +106,7 @@ Public Class v10MTReviewGridCtlTests
         Dim first As New v10MTReviewGridCtl()
         Using boxes As New MessageBoxes(), form As Form = Open(first, New List(Of String), "revsmith", "2", file, False)
             first.AddGridRowFromComboboxSelection("Wrong dose", "100 mg", "10 mg", "dose")
-            first.AddGridRowFromComboboxSelection("Misspelling", "recieve", "receive", "")
+            first.AddGridRowFromComboboxSelection("Misspelling", "recieve", "reçu", "")
             first.SaveGridXML()
             Assert.Empty(boxes.Captions)
         End Using
@@ -121,7 +121,7 @@ Public Class v10MTReviewGridCtlTests
         Using boxes As New MessageBoxes(), form As Form = Open(second, events, "revsmith", "3", file, False)
             second.LoadGridXML()
             Assert.Equal({"Wrong dose", "Misspelling"}, Column(second.MTReviewGrid, "MTReviewCodeDescription"))
-            Assert.Equal({"recieve", "receive"}, {Column(second.MTReviewGrid, "originalText")(1), Column(second.MTReviewGrid, "correctedText")(1)})
+            Assert.Equal({"recieve", "reçu"}, {Column(second.MTReviewGrid, "originalText")(1), Column(second.MTReviewGrid, "correctedText")(1)})
             Assert.True(second.MTReviewGrid.Rows(1).Cells("MTReviewCodeDescription").ReadOnly)
             Assert.Equal("100%", second.lblAccuracyValue.Text)
             Assert.False(second.GridHasNewItems())
@@ -163,6 +163,8 @@ Public Class v10MTReviewGridCtlTests
             review.ReviseGradingScore()
             Assert.Contains("revise", events)
             Assert.True(CBool(review.InRDRCorrectionMode()))
+            Assert.All(review.MTReviewGrid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow),
+                       Sub(r) Assert.Equal(Color.LightGray, r.Cells("Comment").Style.BackColor))
             review.AddGridRowFromComboboxSelection("Misspelling", "x", "y", "typed")
             Dim added As DataGridViewRow = review.MTReviewGrid.Rows(3)
             Assert.Equal({"61", "qauser", "Added during RDR score revision."},
