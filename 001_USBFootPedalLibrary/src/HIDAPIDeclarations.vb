@@ -53,6 +53,10 @@ Friend Module HIDAPIDeclarations
 	End Function
 
 	<DllImport("hid.dll")> _
+	Public Function HidD_FreePreparsedData(ByVal PreparsedData As IntPtr) As Boolean
+	End Function
+
+	<DllImport("hid.dll")> _
 	Public Function HidP_GetCaps(ByVal PreparsedData As IntPtr, ByRef Capabilities As HIDP_CAPS) As Integer
 	End Function
 

@@ -168,6 +168,8 @@ Friend Class HIDDevice
 						m_ReadHandle = IOAPIDeclarations.CreateFile(m_DevicePathname, &H80000000, IOAPIDeclarations.FILE_SHARE_READ Or IOAPIDeclarations.FILE_SHARE_WRITE, SecurityAttributes, 3, IOAPIDeclarations.FILE_FLAG_OVERLAPPED, 0)
 						Return True
 					End If
+					' Another HID device: its query handle is closed.
+					CloseHandle(m_Handle)
 				Else
 					CloseHandle(m_Handle)
 				End If
@@ -193,13 +195,15 @@ Friend Class HIDDevice
 
 		'*********************************************************************************
 		'	Preparsed data is allocated within the HidLib DLL.
-		'	This data must be freed after this sub has completed its execution.
+		'	It is freed once the capabilities have been read from it.
 		'*********************************************************************************
 		If HIDAPIDeclarations.HidD_GetPreparsedData(m_Handle, PreparsedData) Then
 			If HIDAPIDeclarations.HidP_GetCaps(PreparsedData, Capabilities) <> 0 Then
 				m_Capabilities = Capabilities
+				HIDAPIDeclarations.HidD_FreePreparsedData(PreparsedData)
 				Return True
 			Else
+				HIDAPIDeclarations.HidD_FreePreparsedData(PreparsedData)
 				If Not AttemptingReconnect Then RaiseEvent ErrorOccurred(303, "Unable to get the capabilities of the device")
 				Return False
 			End If
@@ -258,16 +262,20 @@ Friend Class HIDDevice
 		ElseIf m.WParam.ToInt32 = DMAPIDeclarations.DBT_DEVICEREMOVECOMPLETE Then
 			' A removal counts only when the removed path matches the opened pedal.
 			If DeviceManagement.CompareDevicePathNames(m, m_DevicePathname) = True Then
-				' The worker loop sees this flag only between waits.
+				' The worker loop sees this flag only between waits, so the exit event wakes it.
 				m_Monitoring = False
 				m_DeviceDisconnected = True
+				SetEvent(m_ExitEvent)
+				' The removed device's handles are closed; a reconnect opens new ones.
+				CloseHandle(m_ReadHandle)
+				CloseHandle(m_Handle)
 				RaiseEvent DeviceDisconnected()
 			End If
 		End If
 	End Sub
 
 	''' <summary>
-	''' Issues one overlapped read per pass. It raises InputReceived on this worker thread with the
+	''' Issues one overlapped read per pass, unless one is still pending. It raises InputReceived on this worker thread with the
 	''' same buffer every time, so handlers that keep the bytes must copy them.
 	''' </summary>
 	Private Sub MonitorThread()
@@ -283,6 +291,8 @@ Friend Class HIDDevice
 		Dim EventHandles(1) As Integer
 		Dim ExitEvent As Integer
 		Dim UsingOldCode As Boolean
+		Dim ReadPending As Boolean = False
+		Dim BufferHandle As GCHandle
 
 		UsingOldCode = UseOldCode()
 		'---------------------------------------------------------------------------------
@@ -311,6 +321,9 @@ Friend Class HIDDevice
 		'   read on this thread, especially important if using this structure for multiple 
 		'   	simultaneous async operations from the same thread.
 		OverlappedStructure.hEvent = ReadHandle
+		' The driver fills the buffer after ReadFile has returned, so the buffer stays pinned until
+		' the last read has ended.
+		BufferHandle = GCHandle.Alloc(ReadBuffer, GCHandleType.Pinned)
 
 		Do While m_Monitoring = True
 			ReadCounter = ReadCounter + 1
@@ -318,7 +331,10 @@ Friend Class HIDDevice
 				ReadCounter = 0
 				ODS("USBFootPedalLibrary.HIDDevice.MonitorThread", "10000 reads")
 			End If
-			IOAPIDeclarations.ReadFile(m_ReadHandle, ReadBuffer(0), ReadBuffer.Length, BytesRead, OverlappedStructure)
+			' A read still pending from the last pass is not issued again. A read that fails at once,
+			' as on a removed device, sets no event, so the loop ends.
+			If Not ReadPending AndAlso IOAPIDeclarations.ReadFile(m_ReadHandle, ReadBuffer(0), ReadBuffer.Length, BytesRead, OverlappedStructure) = 0 _
+				AndAlso Marshal.GetLastWin32Error() <> IOAPIDeclarations.ERROR_IO_PENDING Then Exit Do
 			'***********************************************************************************
 			'   If using old code, check for the successful completion of the read operation.
 			'   If using new code, call Wait for multiple objects and set the hEvents parameter
@@ -327,12 +343,16 @@ Friend Class HIDDevice
 				' This path polls every 20 ms and does not watch the exit event. It leaves only
 				' when m_Monitoring is cleared.
 				Result = IOAPIDeclarations.WaitForSingleObject(ReadHandle, 20)
+				ReadPending = (Result = IOAPIDeclarations.WAIT_TIMEOUT)
 				Select Case Result
 					Case IOAPIDeclarations.WAIT_OBJECT_0
-						ODS("USBFootPedalLibrary.HIDDevice.MonitorThread", "Old code received input: " & SignalArray(ReadBuffer))
-						RaiseEvent InputReceived(ReadBuffer)
+						' A read that ended with an error, as when the device is removed, brings no input.
+						If IOAPIDeclarations.GetOverlappedResult(m_ReadHandle, OverlappedStructure, BytesRead, 0) <> 0 Then
+							ODS("USBFootPedalLibrary.HIDDevice.MonitorThread", "Old code received input: " & SignalArray(ReadBuffer))
+							RaiseEvent InputReceived(ReadBuffer)
+						End If
 					Case IOAPIDeclarations.WAIT_TIMEOUT '(258)
-						'nop
+						'The read stays pending and is waited on again.
 				End Select
 			Else
 				' With bWaitAll False, the wait returns when either event is set, and the result
@@ -340,8 +360,10 @@ Friend Class HIDDevice
 				Result = WaitForMultipleObjects(2, EventHandles(0), False, -1)
 				Select Case Result
 					Case IOAPIDeclarations.WAIT_OBJECT_0
-						ODS("USBFootPedalLibrary.HIDDevice.MonitorThread", "New code received input: " & SignalArray(ReadBuffer))
-						RaiseEvent InputReceived(ReadBuffer)
+						If IOAPIDeclarations.GetOverlappedResult(m_ReadHandle, OverlappedStructure, BytesRead, 0) <> 0 Then
+							ODS("USBFootPedalLibrary.HIDDevice.MonitorThread", "New code received input: " & SignalArray(ReadBuffer))
+							RaiseEvent InputReceived(ReadBuffer)
+						End If
 					' No action is needed here. StopMonitoring cleared m_Monitoring before setting
 					' this event, so the loop ends.
 					Case IOAPIDeclarations.WAIT_OBJECT_0 + 1
@@ -349,6 +371,10 @@ Friend Class HIDDevice
 				End Select
 			End If
 		Loop
+		' A read still pending is cancelled and waited for before its buffer is released.
+		IOAPIDeclarations.CancelIo(m_ReadHandle)
+		IOAPIDeclarations.GetOverlappedResult(m_ReadHandle, OverlappedStructure, BytesRead, 1)
+		BufferHandle.Free()
 		CloseHandle(ExitEvent)
 		CloseHandle(ReadHandle)
 	End Sub

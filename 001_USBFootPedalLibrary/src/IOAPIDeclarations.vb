@@ -41,6 +41,7 @@ Friend Module IOAPIDeclarations
 	Public Const OPEN_EXISTING As Short = 3
 	Public Const WAIT_TIMEOUT = 258
 	Public Const WAIT_OBJECT_0 As Short = 0
+	Public Const ERROR_IO_PENDING As Integer = 997
 
 	<DllImport("kernel32.dll")> _
 	Public Function CancelIo(ByVal hFile As Integer) As Integer
@@ -62,8 +63,16 @@ Friend Module IOAPIDeclarations
 	Public Function CreateFile(ByVal lpFileName As String, ByVal dwDesiredAccess As Integer, ByVal dwShareMode As Integer, ByRef lpSecurityAttributes As SECURITY_ATTRIBUTES, ByVal dwCreationDisposition As Integer, ByVal dwFlagsAndAttributes As Integer, ByVal hTemplateFile As Integer) As Integer
 	End Function
 
-	<DllImport("kernel32.dll")> _
+	<DllImport("kernel32.dll", SetLastError:=True)> _
 	Public Function ReadFile(ByVal hFile As Integer, ByRef lpBuffer As Byte, ByVal nNumberOfBytesToRead As Integer, ByRef lpNumberOfBytesRead As Integer, ByRef lpOverlapped As OVERLAPPED) As Integer
+	End Function
+
+	''' <summary>
+	''' Reports how an overlapped read ended: nonzero for success. With bWait nonzero it first
+	''' waits for a read still pending.
+	''' </summary>
+	<DllImport("kernel32.dll")> _
+	Public Function GetOverlappedResult(ByVal hFile As Integer, ByRef lpOverlapped As OVERLAPPED, ByRef lpNumberOfBytesTransferred As Integer, ByVal bWait As Integer) As Integer
 	End Function
 
 	<DllImport("kernel32.dll")> _

@@ -95,6 +95,32 @@ Public Class USBFootPedalTests
     End Sub
 
     <Fact>
+    Public Sub AReadEndedByTheRemovalBringsNoInput()
+        Dim input As String = New PedalRecorder().InputFile
+        Dim device As New HIDDevice(1523, 255), reports As New Concurrent.ConcurrentQueue(Of String), removed As Boolean
+        AddHandler device.InputReceived, Sub(report) reports.Enqueue(String.Join(" ", report))
+        AddHandler device.DeviceDisconnected, Sub() removed = True
+        Assert.True(device.Initialize(True))
+        device.StartMonitoring()
+        File.AppendAllLines(input, {"00 01 00"})
+        Dim until As Date = Date.Now.AddSeconds(5)
+        Do While reports.IsEmpty AndAlso Date.Now < until
+            Threading.Thread.Sleep(10)
+        Loop
+        ' The next read is pending when the pedal is removed.
+        Threading.Thread.Sleep(100)
+        File.AppendAllLines(input, {"remove"})
+        Do While Not removed AndAlso Date.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Threading.Thread.Sleep(200)
+        device.StopMonitoring()
+        Assert.True(removed)
+        Assert.Equal({"0 1 0"}, reports)
+    End Sub
+
+    <Fact>
     Public Sub RemovalRaisesOnStopAndArrivalReconnects()
         Dim recorder As PedalRecorder = Started(New PedalRecorder())
         recorder.Send("00 02 00", "remove")

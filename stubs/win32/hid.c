@@ -49,6 +49,14 @@ int HidD_GetPreparsedData(int handle, preparsed_t **data)
     return 1;
 }
 
+int HidD_FreePreparsedData(preparsed_t *data)
+{
+    if (!data || data->magic != 0x48494450) return 0;
+    data->magic = 0;
+    free(data);
+    return 1;
+}
+
 int HidP_GetCaps(const preparsed_t *data, HIDP_CAPS *caps)
 {
     if (!data || data->magic != 0x48494450) return HIDP_STATUS_INVALID_PREPARSED_DATA;

@@ -3,6 +3,10 @@
  * (named events are shared) and the stand-in USB pedal, and overlapped reads of the pedal
  * complete by setting the event in their OVERLAPPED structure.
  *
+ * A read sets its OVERLAPPED's Internal (status) and InternalHigh (bytes) when it ends, for
+ * GetOverlappedResult, and ReadFile reports how it started through errno, which Mono hands on as
+ * the last Win32 error.
+ *
  * The stand-in pedal is a HID device whose settings come from the environment:
  *   USBPEDAL_VENDOR, USBPEDAL_PRODUCT   vendor and product ID (decimal); with either unset, no
  *                                       HID device is attached
@@ -14,6 +18,7 @@
  *                                       lines starting with # are skipped
  * hid.c, setupapi.c and user32.c reach the device through the stub_* functions below. */
 #include <ctype.h>
+#include <errno.h>
 #include <pthread.h>
 #include <stdint.h>
 #include <stdio.h>
@@ -32,6 +37,12 @@
 #define FIRST_HANDLE 0x100
 #define QUEUE_SIZE 256
 #define GENERIC_READ ((int)0x80000000)
+#define STATUS_PENDING 0x103
+#define STATUS_CANCELLED ((int)0xC0000120)
+#define STATUS_DEVICE_NOT_CONNECTED ((int)0xC000009D)
+#define ERROR_INVALID_HANDLE 6
+#define ERROR_IO_PENDING 997
+#define ERROR_DEVICE_NOT_CONNECTED 1167
 
 typedef struct {
     int Internal, InternalHigh, Offset, OffsetHigh, hEvent;
@@ -49,6 +60,8 @@ typedef struct {
     event_t *event;          /* EVENT */
     unsigned char *buffer;   /* DEVICE: the pending overlapped read, if buffer is set */
     int length, read_event;
+    OVERLAPPED *overlapped;  /* DEVICE: the pending read's, and the thread that issued it */
+    pthread_t reader;
     int generation;          /* DEVICE: the settings it was opened under */
     unsigned char (*queue)[64]; /* DEVICE opened for reading: its own copy of each report */
     int head, count;
@@ -82,16 +95,14 @@ static int env_int(const char *name, int fallback)
     return value && *value ? atoi(value) : fallback;
 }
 
-static void signal_event(int handle);
+static void finish_read(handle_t *h, int status, int bytes);
 
 /* The device that new settings unplugged fails its pending reads. */
 static void fail_old_reads(void)
 {
     for (int i = 0; i < MAX_HANDLES; i++)
-        if (handles[i].kind == DEVICE && handles[i].buffer && handles[i].generation != generation) {
-            handles[i].buffer = NULL;
-            signal_event(handles[i].read_event);
-        }
+        if (handles[i].kind == DEVICE && handles[i].buffer && handles[i].generation != generation)
+            finish_read(&handles[i], STATUS_DEVICE_NOT_CONNECTED, 0);
 }
 
 /* Called with the lock held. The settings are read again when they have changed, which
@@ -152,6 +163,15 @@ static void signal_event(int handle)
     }
 }
 
+/* Ends a handle's pending read with a status and a byte count. */
+static void finish_read(handle_t *h, int status, int bytes)
+{
+    h->overlapped->Internal = status;
+    h->overlapped->InternalHigh = bytes;
+    h->buffer = NULL;
+    signal_event(h->read_event);
+}
+
 /* Each handle opened for reading gets every report, as HID does; a pending read takes the
  * oldest one of its handle. A removed pedal fails the pending reads and drops what is queued. */
 static void complete_reads(void)
@@ -162,15 +182,13 @@ static void complete_reads(void)
         if (!attached) h->count = 0;
         if (!h->buffer) continue;
         if (!attached) {
-            h->buffer = NULL;
-            signal_event(h->read_event);
+            finish_read(h, STATUS_DEVICE_NOT_CONNECTED, 0);
         } else if (h->count > 0) {
             int n = h->length < report_length ? h->length : report_length;
             memcpy(h->buffer, h->queue[h->head], n);
             h->head = (h->head + 1) % QUEUE_SIZE;
             h->count--;
-            h->buffer = NULL;
-            signal_event(h->read_event);
+            finish_read(h, 0, n);
         }
     }
 }
@@ -414,41 +432,66 @@ int CreateFile(const char *path, int access, int share, void *attributes, int di
 
 /* An overlapped read of one input report: it resets the OVERLAPPED event, and sets it when a
  * report has been copied to the buffer (at once when one is queued), or when the pedal is
- * removed. Returns 0, as Windows does for a read left pending; a read of a removed pedal fails
- * at once and sets nothing. */
+ * removed. Returns 0, as Windows does for a read left pending (last error ERROR_IO_PENDING); a
+ * read of a removed pedal fails at once and sets nothing. */
 int ReadFile(int handle, unsigned char *buffer, int length, int *bytesRead, OVERLAPPED *overlapped)
 {
     pthread_mutex_lock(&lock);
     handle_t *h = get(handle, DEVICE);
+    handle_t *e = overlapped ? get(overlapped->hEvent, EVENT) : NULL;
+    if (e) e->event->signaled = 0;
+    int error = !h ? ERROR_INVALID_HANDLE : ERROR_DEVICE_NOT_CONNECTED;
     if (h && attached && h->generation == generation && overlapped && length > 0) {
-        handle_t *e = get(overlapped->hEvent, EVENT);
-        if (e) e->event->signaled = 0;
         h->buffer = buffer;
         h->length = length;
         h->read_event = overlapped->hEvent;
+        h->overlapped = overlapped;
+        h->reader = pthread_self();
+        overlapped->Internal = STATUS_PENDING;
         if (bytesRead) *bytesRead = 0;
         complete_reads();
+        error = ERROR_IO_PENDING;
     }
     pthread_mutex_unlock(&lock);
+    errno = error;
     return 0;
 }
 
+/* How an overlapped read ended; with wait set, a pending one is waited for first. */
+int GetOverlappedResult(int handle, OVERLAPPED *overlapped, int *bytes, int wait)
+{
+    (void)handle;
+    pthread_mutex_lock(&lock);
+    int status = overlapped->Internal;
+    pthread_mutex_unlock(&lock);
+    if (status == STATUS_PENDING && wait) {
+        WaitForSingleObject(overlapped->hEvent, INFINITE);
+        pthread_mutex_lock(&lock);
+        status = overlapped->Internal;
+        pthread_mutex_unlock(&lock);
+    }
+    if (bytes) *bytes = overlapped->InternalHigh;
+    return status == 0;
+}
+
+/* Cancels the pending read that the calling thread issued on the handle, as Windows does. */
 int CancelIo(int handle)
 {
     pthread_mutex_lock(&lock);
     handle_t *h = get(handle, DEVICE);
-    if (h) h->buffer = NULL;
+    if (h && h->buffer && pthread_equal(h->reader, pthread_self())) finish_read(h, STATUS_CANCELLED, 0);
     pthread_mutex_unlock(&lock);
     return h != NULL;
 }
 
 /* Closing an event also drops any pending read that would set it, so no read outlives the
- * buffer of the thread that waited on it. */
+ * buffer of the thread that waited on it. Closing a device ends its pending read as cancelled. */
 int CloseHandle(int handle)
 {
     pthread_mutex_lock(&lock);
     int index = handle - FIRST_HANDLE, ok = 0;
     if (index >= 0 && index < MAX_HANDLES && handles[index].kind != FREE) {
+        if (handles[index].kind == DEVICE && handles[index].buffer) finish_read(&handles[index], STATUS_CANCELLED, 0);
         if (handles[index].kind == EVENT) {
             for (int i = 0; i < MAX_HANDLES; i++)
                 if (handles[i].kind == DEVICE && handles[i].buffer && handles[i].read_event == handle) handles[i].buffer = NULL;
