@@ -275,8 +275,9 @@ Friend Class HIDDevice
 	End Sub
 
 	''' <summary>
-	''' Issues one overlapped read per pass, unless one is still pending. It raises InputReceived on this worker thread with the
-	''' same buffer every time, so handlers that keep the bytes must copy them.
+	''' Issues one overlapped read per pass, unless one is still pending. It raises InputReceived
+	''' on this worker thread with the same buffer every time, so handlers that keep the bytes
+	''' must copy them.
 	''' </summary>
 	Private Sub MonitorThread()
 		Dim BytesRead As Integer

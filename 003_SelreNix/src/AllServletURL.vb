@@ -192,7 +192,7 @@ Public Class AllServletURL
                 ' Built on the first call, and again for another realm or after a refresh. The
                 ' filtered table is named after its realm.
                 If Me.m_FilteredRealmTable Is Nothing OrElse Me.m_FilteredRealmTable.TableName <> realmName.ToString Then
-                    NetLog.GlobalTrace("SelreNix.AllServletURL.GetNextUrl", " m_FilteredRealmTable Is Nothing  : this should only happen the first time", , True)
+                    NetLog.GlobalTrace("SelreNix.AllServletURL.GetNextUrl", " building m_FilteredRealmTable for " & realmName.ToString, , True)
                     Dim objView As New DataView
                     ' A file without an InfoServer table makes this Nothing. The resulting
                     ' exception is caught by the outer handler, and the function returns Nothing.

@@ -16,7 +16,6 @@ Public Class Debuggingcls
     ''' position.
     ''' </summary>
     Dim tableNames() As String = {"Institution", "Debugging", "InfoServer"}
-    Dim m_InfoSErverCnt As Int16 = 3
     Dim m_InstitutionIndex As Int16 = 2
     Dim m_InfoServerFields() As String = {"infoServerid", "infoServerURL"}
 

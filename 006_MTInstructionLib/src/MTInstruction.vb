@@ -396,13 +396,13 @@ Imports System.Runtime.InteropServices
                 .Item("Criteria") = criteriaStr
                 .Item("instruction") = instructionRow("instructionDbradatro")
                 temphDate = CDate(instructionRow("updatedDate"))
-                .Item("instruction") = FormatLongString(instructionRow("instructionDbradatro"), (Now() - temphDate).Days < m_NewDays)
                 newDanys = (Now() - temphDate).Days
+                .Item("instruction") = FormatLongString(instructionRow("instructionDbradatro"), newDanys < m_NewDays)
                 ' TimeSpan.Days counts whole days only, so with the default NewDays of 3 an
                 ' instruction updated 2 days 23 hours ago is 2 days old and gets the NEW flag,
                 ' while one updated exactly 3 days ago does not. updatedDate is parsed with
                 ' CDate under the current culture.
-                If (Now() - temphDate).Days < m_NewDays Then
+                If newDanys < m_NewDays Then
                     .Item("instruction") = "       NEW ! " + .Item("instruction")
                     Me.HasNewInstructions = True
                 End If
