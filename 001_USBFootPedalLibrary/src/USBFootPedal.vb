@@ -27,10 +27,7 @@ Public Class USBFootPedal
 	End Sub
 
 	Public Function Initialize(ByVal FirstInitialization As Boolean) As Boolean
-		Dim ReturnValue As Boolean
-
-		ReturnValue = m_HIDDevice.Initialize(FirstInitialization)
-		Return ReturnValue
+		Return m_HIDDevice.Initialize(FirstInitialization)
 	End Function
 
 	Public Sub StartMonitoring()
@@ -47,8 +44,8 @@ Public Class USBFootPedal
 		Dim LeftButtonChanged As Boolean
         Dim CenterButtonChanged As Boolean
         Dim RightButtonChanged As Boolean
-        Dim LeftCenterUp As Boolean = False
-        Dim LeftRightUp As Boolean = False
+        Dim LeftHeld As Boolean = False
+        Dim RightHeld As Boolean = False
 
 		NewInput = Input(1)
 		If NewInput = m_OldInput Then
@@ -62,19 +59,19 @@ Public Class USBFootPedal
         ' Otherwise nothing is raised and m_OldInput keeps its value. Example: old 1, new 3 raises
         ' nothing and keeps 1.
         If (NewInput And LEFT_BUTTON_PRESSED) = LEFT_BUTTON_PRESSED And (m_OldInput And LEFT_BUTTON_PRESSED) = LEFT_BUTTON_PRESSED Then
-            LeftCenterUp = True
+            LeftHeld = True
         End If
         If (NewInput And RIGHT_BUTTON_PRESSED) = RIGHT_BUTTON_PRESSED And (m_OldInput And RIGHT_BUTTON_PRESSED) = RIGHT_BUTTON_PRESSED Then
-            LeftRightUp = True
+            RightHeld = True
         End If
         ' Set bits mark changed buttons. Old 1 and new 4 give 5, which is a left release and a
         ' right press.
-        Dim CHANGED_BUTTONS = NewInput Xor m_OldInput
-        If CHANGED_BUTTONS And LEFT_BUTTON_PRESSED Then LeftButtonChanged = True
-        If CHANGED_BUTTONS And CENTER_BUTTON_PRESSED Then CenterButtonChanged = True
-        If CHANGED_BUTTONS And RIGHT_BUTTON_PRESSED Then RightButtonChanged = True
+        Dim ChangedButtons = NewInput Xor m_OldInput
+        If ChangedButtons And LEFT_BUTTON_PRESSED Then LeftButtonChanged = True
+        If ChangedButtons And CENTER_BUTTON_PRESSED Then CenterButtonChanged = True
+        If ChangedButtons And RIGHT_BUTTON_PRESSED Then RightButtonChanged = True
 
-        If LeftCenterUp OrElse LeftRightUp Then
+        If LeftHeld OrElse RightHeld Then
             ' Not binds tighter than And, and True converts to -1, so this is nonzero only when
             ' the center bit changed and is now clear.
             If CenterButtonChanged And Not NewInput And CENTER_BUTTON_PRESSED Then
