@@ -1,8 +1,6 @@
 Imports System.Runtime.InteropServices
-Imports System.Runtime
 Imports System.Threading
 Imports System.IO
-Imports System.Windows
 
 ''' <summary>
 ''' Finds the HID device by vendor and product ID and reads its input reports on a worker thread. It
@@ -11,9 +9,7 @@ Imports System.Windows
 Friend Class HIDDevice
 	Declare Sub OutputDebugString Lib "kernel32" Alias "OutputDebugStringA" (ByVal lpOutputString As String)
 	Declare Function SetEvent Lib "kernel32" (ByVal hEvent As Integer) As Integer
-	Declare Function ResetEvent Lib "kernel32" (ByVal hEvent As Integer) As Integer
 	Declare Function WaitForMultipleObjects Lib "kernel32" (ByVal nCount As Integer, ByRef lpHandles As Integer, ByVal bWaitAll As Integer, ByVal dwMilliseconds As Integer) As Integer
-	Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Integer) As Integer
 	Private m_HIDGuid As Guid
     ''' <summary>
     ''' This stays True until Initialize checks the flag file, so the constructor's debug message is
@@ -130,8 +126,8 @@ Friend Class HIDDevice
 		'---------------------------------------------------------------------------------
 		Do
 			' Access 0 only queries the device. Reading uses the separate overlapped handle opened
-			' once the pedal matches. 3 is OPEN_EXISTING.
-			m_Handle = IOAPIDeclarations.CreateFile(DevicePathNames(DeviceIndex), 0, IOAPIDeclarations.FILE_SHARE_READ Or IOAPIDeclarations.FILE_SHARE_WRITE, SecurityAttributes, 3, 0, 0)
+			' once the pedal matches.
+			m_Handle = IOAPIDeclarations.CreateFile(DevicePathNames(DeviceIndex), 0, IOAPIDeclarations.FILE_SHARE_READ Or IOAPIDeclarations.FILE_SHARE_WRITE, SecurityAttributes, IOAPIDeclarations.OPEN_EXISTING, 0, 0)
 			If m_Handle <> IOAPIDeclarations.INVALID_HANDLE_VALUE Then
 				' HidD_GetAttributes requires Size to hold the structure size before the call.
 				m_Attributes.Size = Marshal.SizeOf(m_Attributes)
@@ -162,10 +158,9 @@ Friend Class HIDDevice
 						' Lets the HID driver queue up to 128 input reports between reads.
 						HIDAPIDeclarations.HidD_SetNumInputBuffers(m_Handle, 128)
 						m_DevicePathname = DevicePathNames(DeviceIndex)
-						' &H80000000 is GENERIC_READ. The overlapped flag is required because
-						' MonitorThread waits on the event in its OVERLAPPED structure. m_Handle
-						' stays open for GetCapabilities.
-						m_ReadHandle = IOAPIDeclarations.CreateFile(m_DevicePathname, &H80000000, IOAPIDeclarations.FILE_SHARE_READ Or IOAPIDeclarations.FILE_SHARE_WRITE, SecurityAttributes, 3, IOAPIDeclarations.FILE_FLAG_OVERLAPPED, 0)
+						' The overlapped flag is required because MonitorThread waits on the event in
+						' its OVERLAPPED structure. m_Handle stays open for GetCapabilities.
+						m_ReadHandle = IOAPIDeclarations.CreateFile(m_DevicePathname, IOAPIDeclarations.GENERIC_READ, IOAPIDeclarations.FILE_SHARE_READ Or IOAPIDeclarations.FILE_SHARE_WRITE, SecurityAttributes, IOAPIDeclarations.OPEN_EXISTING, IOAPIDeclarations.FILE_FLAG_OVERLAPPED, 0)
 						Return True
 					End If
 					' Another HID device: its query handle is closed.
@@ -236,7 +231,7 @@ Friend Class HIDDevice
 		DeviceNotificationHandle = DMAPIDeclarations.RegisterDeviceNotification(m_WndProcForm.Handle, DeviceBroadcastHeaderPointer, DMAPIDeclarations.DEVICE_NOTIFY_WINDOW_HANDLE)
 		Marshal.PtrToStructure(DeviceBroadcastHeaderPointer, DeviceBroadcastHeader)
 		Marshal.FreeHGlobal(DeviceBroadcastHeaderPointer)
-		If DeviceNotificationHandle.ToInt32 = IntPtr.Zero.ToInt32 Then
+		If DeviceNotificationHandle = IntPtr.Zero Then
 			RaiseEvent ErrorOccurred(300, "An unspecified error occurred while registering for device notifications")
 			Return False
 		End If
@@ -284,7 +279,7 @@ Friend Class HIDDevice
 		' Capabilities must already be filled by GetCapabilities. A zero length gives an empty
 		' buffer.
 		Dim ReadBuffer(Capabilities.InputReportByteLength - 1) As Byte
-		Dim ReadHandle As Integer
+		Dim ReadEvent As Integer
 		Dim OverlappedStructure As IOAPIDeclarations.OVERLAPPED
 		Dim Result As Long
 		Dim ReadCounter As Long = 0
@@ -306,11 +301,11 @@ Friend Class HIDDevice
 
 		'********************************************************************************
 		'   Get handle for event to be used for overlapped structure
-		ReadHandle = IOAPIDeclarations.CreateEvent(USBSecurityAttributes, True, False, "")
+		ReadEvent = IOAPIDeclarations.CreateEvent(USBSecurityAttributes, True, False, "")
 		' Opens the named event created in Initialize. For an existing name, the attributes and
 		' initial state given here are ignored.
 		ExitEvent = IOAPIDeclarations.CreateEvent(USBSecurityAttributes, True, False, "USBFootPedalExitEvent")
-		EventHandles(0) = ReadHandle
+		EventHandles(0) = ReadEvent
 		EventHandles(1) = ExitEvent
 
 		'********************************************************************************
@@ -321,7 +316,7 @@ Friend Class HIDDevice
 		'   	Set the event handle in the Overlapped structure to indicate an asynchronous 
 		'   read on this thread, especially important if using this structure for multiple 
 		'   	simultaneous async operations from the same thread.
-		OverlappedStructure.hEvent = ReadHandle
+		OverlappedStructure.hEvent = ReadEvent
 		' The driver fills the buffer after ReadFile has returned, so the buffer stays pinned until
 		' the last read has ended.
 		BufferHandle = GCHandle.Alloc(ReadBuffer, GCHandleType.Pinned)
@@ -343,7 +338,7 @@ Friend Class HIDDevice
 			If UsingOldCode Then
 				' This path polls every 20 ms and does not watch the exit event. It leaves only
 				' when m_Monitoring is cleared.
-				Result = IOAPIDeclarations.WaitForSingleObject(ReadHandle, 20)
+				Result = IOAPIDeclarations.WaitForSingleObject(ReadEvent, 20)
 				ReadPending = (Result = IOAPIDeclarations.WAIT_TIMEOUT)
 				Select Case Result
 					Case IOAPIDeclarations.WAIT_OBJECT_0
@@ -377,22 +372,16 @@ Friend Class HIDDevice
 		IOAPIDeclarations.GetOverlappedResult(m_ReadHandle, OverlappedStructure, BytesRead, 1)
 		BufferHandle.Free()
 		CloseHandle(ExitEvent)
-		CloseHandle(ReadHandle)
+		CloseHandle(ReadEvent)
 	End Sub
 
     Private Function DoLogging() As Boolean
-        Dim UseLogging As Boolean
         ' Logging is on only when this flag file exists in AppPath.
-        UseLogging = File.Exists(AppPath() & "\FootpedalLog.flg")
-        Return UseLogging
+        Return File.Exists(AppPath() & "\FootpedalLog.flg")
     End Function
 
 	Private Function UseOldCode() As Boolean
-		Dim CheckForOldCode As Boolean
-
-		CheckForOldCode = File.Exists(AppPath() & "\UseOldUSB.flg")
-
-		Return CheckForOldCode
+		Return File.Exists(AppPath() & "\UseOldUSB.flg")
 	End Function
 
 	Private Function AppPath() As String
@@ -415,10 +404,8 @@ Friend Class HIDDevice
 	End Function
 
 	Private Sub ODS(ByVal proc As String, ByVal msg As String)
-        Dim ToReadout As String
 		If m_DoLogging Then
-            ToReadout = proc & vbTab & msg
-			OutputDebugString(ToReadout)
+			OutputDebugString(proc & vbTab & msg)
 		End If
 	End Sub
 
