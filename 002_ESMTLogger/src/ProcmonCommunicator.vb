@@ -43,14 +43,13 @@ Module ProcmonCommunicator
             ' If the first class and title pair finds no window, a second class name is tried with
             ' the same title.
             If IsWindow(ProcMonHwnd) = 0 Then
-                winTitleStr = "ThunderFormDC"
-                winClassStr = "ESMTProcMon"
-                ProcMonHwnd = FindWindow(winTitleStr, winClassStr)
+                winClassStr = "ThunderFormDC"
+                ProcMonHwnd = FindWindow(winClassStr, winTitleStr)
             End If
             If IsWindow(ProcMonHwnd) = 0 Then
-                NetLog.GlobalErrorsLog("modProcMonMessages.ProcMonHwnd", "Unable to find ESMT Process Monitor window", CType(2, NetLog.ERROR_SEVERITY_TYPE), False)
+                NetLog.GlobalErrorsLog("modProcMonMessages.ProcMonHwnd", "Unable to find ESMT Process Monitor window", NetLog.ERROR_SEVERITY_TYPE.Error, False)
             Else
-                NetLog.GlobalTrace("modProcMonMessages.ProcMonHwnd", "Posting message to " & Hex(ProcMonHwnd), CType(2, NetLog.TRACE_LEVEL), True, False, CType(1, NetLog.LOG_ENTRY_TYPE))
+                NetLog.GlobalTrace("modProcMonMessages.ProcMonHwnd", "Posting message to " & Hex(ProcMonHwnd), NetLog.TRACE_LEVEL.NORMAL, True, False, NetLog.LOG_ENTRY_TYPE.Information)
             End If
         Catch ex As Exception
             NetLog.GlobalErrorsLog("ESMTLogger.ProcmonCommunicator.ProcMonHwnd", ex, CType(-1, NetLog.ERROR_SEVERITY_TYPE), False)
@@ -62,7 +61,7 @@ Module ProcmonCommunicator
 
     Public Sub PostMessageToMonitor(ByVal uMsg As Long)
         Try
-            NetLog.GlobalTrace("modProcMonMessages.PostMessageToMonitor", "Posting message " & uMsg, CType(2, NetLog.TRACE_LEVEL), True, False, CType(1, NetLog.LOG_ENTRY_TYPE))
+            NetLog.GlobalTrace("modProcMonMessages.PostMessageToMonitor", "Posting message " & uMsg, NetLog.TRACE_LEVEL.NORMAL, True, False, NetLog.LOG_ENTRY_TYPE.Information)
             ' The handle is looked up on every post rather than cached, so a restarted monitor is
             ' still found. wParam carries this process ID, and lParam is always 0.
             PostMessage(ProcMonHwnd(), uMsg, GetCurrentProcessId(), 0)
