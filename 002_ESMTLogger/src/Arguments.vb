@@ -2,13 +2,13 @@ Public Class Arguments
     Private m_CommandLineArgs As New System.Collections.Specialized.StringDictionary()
 
     Public Sub New()
-        Dim bFirstArg As Boolean = False
+        Dim exeNameSkipped As Boolean = False
         For Each S As String In System.Environment.GetCommandLineArgs()
-            If bFirstArg Then
+            If exeNameSkipped Then
                 Me.ParseArg(S)
             Else
                 ' Skip the .EXE name
-                bFirstArg = True
+                exeNameSkipped = True
             End If
         Next
     End Sub
@@ -16,8 +16,7 @@ Public Class Arguments
     Private Sub ParseArg(ByVal arg As String)
         Dim ArgNameVal() As String = Split(arg, "=")
         If ArgNameVal.Length = 2 Then
-            Dim s As String = "GlobalTracer.Arguments.ParseArg:" & vbTab & "ArgName: " & ArgNameVal(0) & ". Argval: " & ArgNameVal(1)
-            OutputDebugString(s)
+            OutputDebugString("GlobalTracer.Arguments.ParseArg:" & vbTab & "ArgName: " & ArgNameVal(0) & ". Argval: " & ArgNameVal(1))
             m_CommandLineArgs.Add(UCase(ArgNameVal(0)), ArgNameVal(1))
         Else
             MessageBox.Show("Invalid argument format to GlobalTracer: " & arg & vbNewLine & _
@@ -43,7 +42,7 @@ Public Class Arguments
         End Get
     End Property
 
-    Public ReadOnly Property AppPath()
+    Public ReadOnly Property AppPath() As String
         Get
             If m_AppPath.Length = 0 Then
                 m_AppPath = CommandLineArgValue("APPPATH")
@@ -52,7 +51,7 @@ Public Class Arguments
         End Get
     End Property
 
-    Public ReadOnly Property AppName()
+    Public ReadOnly Property AppName() As String
         Get
             If m_AppName.Length = 0 Then
                 m_AppName = CommandLineArgValue("APPNAME")

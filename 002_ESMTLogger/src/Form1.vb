@@ -6,7 +6,7 @@ Public Class Form1
     Private Const WM_USER As Integer = 1024
     Private Const ESMT_NOTIFYPROCMON As Integer = WM_USER + 1
     Private Const WM_COPYDATA As Integer = &H4A
-    <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential)> Private Structure CopyDataStruct
+    <StructLayout(LayoutKind.Sequential)> Private Structure CopyDataStruct
         Public dwData As IntPtr
         Public cbData As Integer
         Public lpData As IntPtr
@@ -38,11 +38,10 @@ Public Class Form1
     Protected Overrides Sub WndProc(ByRef msg As System.Windows.Forms.Message)
         Select Case msg.Msg
             Case ESMT_NOTIFYPROCMON
-                ProcmonCommunicator.PostMessageToMonitor(WM_USER + 10)
+                ProcmonCommunicator.PostMessageToMonitor(ProcmonCommunicator.PM_ESMTLOGGER)
             Case WM_COPYDATA
                 Try
-                    Dim cd As New CopyDataStruct
-                    cd = CType(Marshal.PtrToStructure(msg.LParam, cd.GetType), CopyDataStruct)
+                    Dim cd As CopyDataStruct = CType(Marshal.PtrToStructure(msg.LParam, GetType(CopyDataStruct)), CopyDataStruct)
                     Me.QueueData(cd, msg.WParam.ToString)
                 Catch ex As Exception
                     DotNetTraceLibrary.ApplicationEventLog.WriteEntry(ex.Message & ex.ToString)
@@ -55,7 +54,7 @@ Public Class Form1
     Private Sub QueueData(ByVal cds As CopyDataStruct, ByVal formatAsXML As String)
         If cds.cbData > 0 Then
             Dim msg As String
-            msg = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(cds.lpData, cds.cbData)
+            msg = Marshal.PtrToStringAnsi(cds.lpData, cds.cbData)
             If formatAsXML = "1" Then
                 Try
                     Dim xmlData As String
@@ -81,8 +80,7 @@ Public Class Form1
         End If
     End Sub
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim s As String = "ESMTLogger.Form1.Form1_Load:" & vbTab & "Entering sub"
-        OutputDebugString(s)
+        OutputDebugString("ESMTLogger.Form1.Form1_Load:" & vbTab & "Entering sub")
 
         Me.Hide()
 
@@ -93,9 +91,7 @@ Public Class Form1
         m_ErrorLog = New MessageQueue(MessageQueue.MessageType.Error, m_CommandLine)
         WriteThread = New Threading.Thread(AddressOf WriteThreadProc)
 
-        With WriteThread
-            .Start()
-        End With
+        WriteThread.Start()
 
     End Sub
     Private Function Caption(ByVal application As String) As String
@@ -113,8 +109,7 @@ Public Class Form1
                 Try
                     Me.FlushQueues()
                 Catch ex As Exception
-                    Dim sb As New System.Text.StringBuilder("Form1.WriteThreadProc Error: " & ex.Message & vbNewLine & ex.StackTrace)
-                    Me.LogError(sb.ToString())
+                    Me.LogError("Form1.WriteThreadProc Error: " & ex.Message & vbNewLine & ex.StackTrace)
                 End Try
             End While
             Me.FlushQueues()
@@ -131,7 +126,7 @@ Public Class Form1
         m_ErrorLog.FlushQueueToDisk()
     End Sub
 
-    Private Sub LogError(ByVal errString)
+    Private Sub LogError(ByVal errString As String)
         Try
             ' Log errors to both detail and summary errors, so that people will see it in either
             ' output mode
@@ -189,7 +184,6 @@ Public Class Form1
 
         Catch ex As Exception
 
-            XMLFormat = unformattedXml
             DotNetTraceLibrary.ApplicationEventLog.WriteEntry(ex.Message & ": " & ex.ToString)
             XMLFormat = "ESMTLogger.Form1.XMLFormat: Error while formatting the XML as below :" & vbNewLine & vbNewLine & "Error :" & ex.Message & vbNewLine & vbNewLine & "XML : " & unformattedXml
 

@@ -64,7 +64,6 @@ Public Class MessageQueue
 
             SyncLock m_MessageArray
                 messageBuffer = New StringBuilder(m_TotalMessageLength)
-                Dim firstEntry As Boolean = True
 
                 For Each Message As String In m_MessageArray
                     ODS(Message)
