@@ -176,13 +176,8 @@ Public Module NetLog
     ''' each run starts new log files instead of reusing the saved root.
     ''' </summary>
     Public Sub DefaultInit()
-        Dim strAppDir As String
-        Dim sLogRoot As String
-
         Try
-            strAppDir = System.Environment.CurrentDirectory
-            sLogRoot = GetNewLogRoot()
-            Init(strAppDir, sLogRoot)
+            Init(System.Environment.CurrentDirectory, GetNewLogRoot())
 
         Catch Ex As Exception
             ' Init has not run if the failure came before it. GlobalErrorsLog then calls the
@@ -258,13 +253,9 @@ Public Module NetLog
 
 
     Private Function GetNewLogRoot() As String
-        Dim szString As String
-
         ' Month abbreviation, day, 24-hour hour and minute, e.g. March 7 at 21:05 gives
         ' "Mar07_2105". The month text follows the current culture.
-        szString = Date.Now.ToString("MMMdd_HHmm")
-
-        Return szString
+        Return Date.Now.ToString("MMMdd_HHmm")
     End Function
 
     Private Sub WriteLogRoot(ByVal logRoot As String)
@@ -310,20 +301,16 @@ Public Module NetLog
     ''' milliseconds, "MM-dd-yy HH:mm:ss.fff". Without a stamp the line still starts with a tab, so
     ''' the columns stay aligned.
     ''' </summary>
-    Friend Function LogStatement(ByVal proc As String, ByVal msg As String, Optional ByVal withTimeStamp As Boolean = True) As Object
+    Friend Function LogStatement(ByVal proc As String, ByVal msg As String, Optional ByVal withTimeStamp As Boolean = True) As String
 
         Dim sStamp As String
-        Dim sSeparator As String
-        Dim dDate As DateTime
 
         sStamp = ""
-        sSeparator = vbTab
         If withTimeStamp Then
-            dDate = Date.Now
-            sStamp = dDate.ToString("MM-dd-yy HH:mm:ss.fff")
+            sStamp = Date.Now.ToString("MM-dd-yy HH:mm:ss.fff")
         End If
 
-        Return sStamp & sSeparator & System.Diagnostics.Process.GetCurrentProcess.ProcessName & sSeparator & proc & sSeparator & msg
+        Return sStamp & vbTab & System.Diagnostics.Process.GetCurrentProcess.ProcessName & vbTab & proc & vbTab & msg
 
     End Function
 
@@ -369,12 +356,7 @@ Public Module NetLog
     ''' </summary>
     Public Function ErrorMessage(ByVal ex As Exception) As String
 
-        Dim Y As Exception
-        Dim str As String
-        Y = ex
-        str = Y.Message & vbCrLf & "Stack Trace: " & vbCrLf & vbCrLf & Y.StackTrace
-        Y = Nothing
-        Return str
+        Return ex.Message & vbCrLf & "Stack Trace: " & vbCrLf & vbCrLf & ex.StackTrace
 
     End Function
 
@@ -409,7 +391,6 @@ Public Module NetLog
     ''' </summary>
     Private Function DebuggerObjectInitialized() As Boolean
         Dim b As Boolean
-        Dim Y As Exception
         Try
             b = False
             m_objBradatroDbg = CreateObject("bradaTroDbgV8.clsDebug")
@@ -418,7 +399,7 @@ Public Module NetLog
                 m_objBradatroDbg.ParseErrorsToDiagnose()
                 b = True
             End If
-        Catch Y
+        Catch
 
         End Try
 
