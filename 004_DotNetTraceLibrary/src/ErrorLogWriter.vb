@@ -24,8 +24,7 @@ Friend Class ErrorLogWriter
 						  ByVal errorInfo As ErrorLogWriter.ParsedError)
 
 		Dim traceMsg As String
-		Dim msg As Object
-		Dim button As DialogResult
+		Dim msg As String
 
 		' Any failure while tracing or showing the box goes to the event log and is not rethrown,
 		' so reporting an error never raises a second one.
@@ -36,13 +35,13 @@ Friend Class ErrorLogWriter
 
 			' Traced before the box is shown, since MessageBox.Show blocks until the user presses
 			' OK.
-			traceMsg = CStr(NetLog.LogStatement(proc, "MSGBOX: " & msg, True))
+			traceMsg = NetLog.LogStatement(proc, "MSGBOX: " & msg, True)
 			' Show information in the Trace window
 			NetLog.WriteToDetailAndSummary(traceMsg)
 
-			button = MessageBox.Show(CStr(msg), NetLog.AppName, MessageBoxButtons.OK) ' Display the MsgBox
+			MessageBox.Show(msg, NetLog.AppName, MessageBoxButtons.OK) ' Display the MsgBox
 
-			NetLog.WriteToDetailAndSummary(CStr(NetLog.LogStatement(proc, "User pressed OK", True)))
+			NetLog.WriteToDetailAndSummary(NetLog.LogStatement(proc, "User pressed OK", True))
 		Catch ex As Exception
 			ApplicationEventLog.WriteEntry("DotNetTraceLibrary.ErrorLogWriter.ShowError" & vbTab & ex.Message)
 		Finally
@@ -117,7 +116,7 @@ Friend Class ErrorLogWriter
 
 		' Used only when no message box is shown, because ShowError traces its own text.
 		Dim fullMessage As String
-		fullMessage = CStr(NetLog.LogStatement(proc, errorInfo.FullMessage, True))
+		fullMessage = NetLog.LogStatement(proc, errorInfo.FullMessage, True)
 
 		' Only write to the error log itself
 		AppendErrorNode(errorInfo)
@@ -228,13 +227,11 @@ Friend Class ErrorLogWriter
 		End Function
 
 		Private Function NodeStart(ByVal nodeName As String, Optional ByVal nestLevel As Long = 0) As String
-			Dim tag As String = Space(CInt(nestLevel * 4)) & "<" & nodeName & ">"
-			Return tag
+			Return Space(CInt(nestLevel * 4)) & "<" & nodeName & ">"
 		End Function
 
 		Private Function NodeEnd(ByVal nodeName As String, Optional ByVal nestLevel As Long = 0) As String
-			Dim tag As String = Space(CInt(nestLevel * 4)) & "</" & nodeName & ">"
-			Return tag
+			Return Space(CInt(nestLevel * 4)) & "</" & nodeName & ">"
 		End Function
 
 	End Class

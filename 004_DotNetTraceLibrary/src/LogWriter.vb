@@ -164,7 +164,7 @@ Friend Class LogWriter
         ' The caption is read into a 256-character buffer, so longer captions are cut. "***NONE"
         ' stands for no text.
         sLPStr = New String(vbNullChar, 256)
-        nRes = GetWindowText((hWnd), sLPStr, 256)
+        nRes = GetWindowText(hWnd, sLPStr, 256)
         If nRes > 0 Then
             sStr = Left(sLPStr, nRes)
         Else
@@ -193,7 +193,7 @@ Friend Class LogWriter
         Marshal.StructureToPtr(CopyData, lpData, True)
         ' WM_COPYDATA with SendMessage blocks until the trace window has handled the message, so
         ' both buffers can be freed once it returns.
-        LogWriter.SendMessage(m_hWndGlobalTrace, WM_COPYDATA, CInt(0), lpData)
+        LogWriter.SendMessage(m_hWndGlobalTrace, WM_COPYDATA, 0, lpData)
         Marshal.FreeCoTaskMem(CopyData.lpData)
         Marshal.FreeCoTaskMem(lpData)
     End Sub
