@@ -105,9 +105,9 @@ namespace MTFootPedalLibrary
             // Synchronized add and remove lock the instance, so handlers attached from different
             // threads are not lost while the delegate chain is rebuilt.
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { OnLeftButtonEvent = (OnLeftButtonEventHandler)System.Delegate.Combine(OnLeftButtonEvent, value); }
+            add { OnLeftButtonEvent = (OnLeftButtonEventHandler)Delegate.Combine(OnLeftButtonEvent, value); }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { OnLeftButtonEvent = (OnLeftButtonEventHandler)System.Delegate.Remove(OnLeftButtonEvent, value); }
+            remove { OnLeftButtonEvent = (OnLeftButtonEventHandler)Delegate.Remove(OnLeftButtonEvent, value); }
         }
 
         private OnCenterButtonEventHandler OnCenterButtonEvent;
@@ -115,9 +115,9 @@ namespace MTFootPedalLibrary
         public event OnCenterButtonEventHandler OnCenterButton
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { OnCenterButtonEvent = (OnCenterButtonEventHandler)System.Delegate.Combine(OnCenterButtonEvent, value); }
+            add { OnCenterButtonEvent = (OnCenterButtonEventHandler)Delegate.Combine(OnCenterButtonEvent, value); }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { OnCenterButtonEvent = (OnCenterButtonEventHandler)System.Delegate.Remove(OnCenterButtonEvent, value); }
+            remove { OnCenterButtonEvent = (OnCenterButtonEventHandler)Delegate.Remove(OnCenterButtonEvent, value); }
         }
 
         private OnRightButtonEventHandler OnRightButtonEvent;
@@ -125,9 +125,9 @@ namespace MTFootPedalLibrary
         public event OnRightButtonEventHandler OnRightButton
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { OnRightButtonEvent = (OnRightButtonEventHandler)System.Delegate.Combine(OnRightButtonEvent, value); }
+            add { OnRightButtonEvent = (OnRightButtonEventHandler)Delegate.Combine(OnRightButtonEvent, value); }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { OnRightButtonEvent = (OnRightButtonEventHandler)System.Delegate.Remove(OnRightButtonEvent, value); }
+            remove { OnRightButtonEvent = (OnRightButtonEventHandler)Delegate.Remove(OnRightButtonEvent, value); }
         }
 
         private OnStopEventHandler OnStopEvent;
@@ -135,9 +135,9 @@ namespace MTFootPedalLibrary
         public event OnStopEventHandler OnStop
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { OnStopEvent = (OnStopEventHandler)System.Delegate.Combine(OnStopEvent, value); }
+            add { OnStopEvent = (OnStopEventHandler)Delegate.Combine(OnStopEvent, value); }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { OnStopEvent = (OnStopEventHandler)System.Delegate.Remove(OnStopEvent, value); }
+            remove { OnStopEvent = (OnStopEventHandler)Delegate.Remove(OnStopEvent, value); }
         }
 
         private OnErrorEventHandler OnErrorEvent;
@@ -145,9 +145,9 @@ namespace MTFootPedalLibrary
         public event OnErrorEventHandler OnError
         {
             [MethodImpl(MethodImplOptions.Synchronized)]
-            add { OnErrorEvent = (OnErrorEventHandler)System.Delegate.Combine(OnErrorEvent, value); }
+            add { OnErrorEvent = (OnErrorEventHandler)Delegate.Combine(OnErrorEvent, value); }
             [MethodImpl(MethodImplOptions.Synchronized)]
-            remove { OnErrorEvent = (OnErrorEventHandler)System.Delegate.Remove(OnErrorEvent, value); }
+            remove { OnErrorEvent = (OnErrorEventHandler)Delegate.Remove(OnErrorEvent, value); }
         }
 
         /// <summary>
@@ -306,7 +306,7 @@ namespace MTFootPedalLibrary
             {
                 if (OnStopEvent != null) OnStopEvent();
             }
-            catch (Exception ex)
+            catch (Exception)
             {
             }
         }
@@ -321,7 +321,7 @@ namespace MTFootPedalLibrary
             {
                 if (OnErrorEvent != null) OnErrorEvent(ErrorCode, ErrorMessage);
             }
-            catch (Exception ex)
+            catch (Exception)
             {
             }
         }
@@ -447,7 +447,7 @@ namespace MTFootPedalLibrary
             return Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\bradaTro\\EditScriptMTV10";
         }
 
-        public MTFootPedal() : base()
+        public MTFootPedal()
         {
             // Logging is on only while the flag file exists (see DoLogging).
             m_DoLogging = DoLogging();
