@@ -1,4 +1,3 @@
-Imports System.Data.OleDb
 Imports System.Text
 Imports DotNetTraceLibrary
 Imports System.Xml
@@ -98,7 +97,7 @@ Imports System.Runtime.InteropServices
         Try
             xmlSR = New System.IO.StringReader(xmlString)
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("SelreNix.AllServletURL.xmlResponseStream", ex, NetLog.ERROR_SEVERITY_TYPE.Failure, False)
+            NetLog.GlobalErrorsLog("MTInstructionLib.MTInstruction.XmlResponseStream", ex, NetLog.ERROR_SEVERITY_TYPE.Failure, False)
 
         End Try
         Return xmlSR
@@ -106,18 +105,18 @@ Imports System.Runtime.InteropServices
     Public Sub BuildInstructions(ByVal utteranceId As Integer)
         ' For example, utteranceId 42 reads "<AppPath>Downloads\local_42.hd3".
         ' ReBuildInstructions uses the same name.
-        Dim instructionFileP As String = DownloadsPath & "local_" & utteranceId.ToString & ".hd3"
+        Dim instructionFilePath As String = DownloadsPath & "local_" & utteranceId.ToString & ".hd3"
         Try
             ' Rows read for an earlier utterance are dropped first, so they are not built again.
             m_InstructionDS.Clear()
-            m_InstructionDS.ReadXml(instructionFileP)
+            m_InstructionDS.ReadXml(instructionFilePath)
             GetInstructions()
         Catch ex As Exception
             NetLog.GlobalErrorsLog("MTInstructionLib.MTInstruction.BuildInstructions", ex, NetLog.ERROR_SEVERITY_TYPE.Failure, False)
         End Try
     End Sub
     Public Sub ReBuildInstructions(ByVal utteranceId As Integer, ByVal mtInstructionString As String)
-        Dim instructionFileP As String = DownloadsPath & "local_" & utteranceId.ToString & ".hd3"
+        Dim instructionFilePath As String = DownloadsPath & "local_" & utteranceId.ToString & ".hd3"
         Dim newInstructionDS As DataSet = New DataSet("InfoResponse")
         Try
             ' A blank or whitespace-only string leaves the cached file untouched rather than
@@ -138,7 +137,7 @@ Imports System.Runtime.InteropServices
             ' string fails here and the file is not changed. Rows read by an earlier call are
             ' dropped first, so the file's other tables are written back once, not doubled.
             m_InstructionDS.Clear()
-            m_InstructionDS.ReadXml(instructionFileP)
+            m_InstructionDS.ReadXml(instructionFilePath)
             ' Clearing the rows instead of replacing the table keeps the schema read from the
             ' cached file. If the editor string has no such table, the cached table is left
             ' empty.
@@ -165,9 +164,9 @@ Imports System.Runtime.InteropServices
             ' Marks the merged rows as unchanged before the dataset is written back over the
             ' cached file.
             m_InstructionDS.AcceptChanges()
-            m_InstructionDS.WriteXml(instructionFileP)
+            m_InstructionDS.WriteXml(instructionFilePath)
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("MTInstructionLib.MTInstruction.BuildInstructions", ex, NetLog.ERROR_SEVERITY_TYPE.Failure, False)
+            NetLog.GlobalErrorsLog("MTInstructionLib.MTInstruction.ReBuildInstructions", ex, NetLog.ERROR_SEVERITY_TYPE.Failure, False)
         End Try
     End Sub
     Private Sub GetInstructions()
@@ -186,7 +185,6 @@ Imports System.Runtime.InteropServices
                 Exit Sub
             End If
             For Each Instructionrow In m_InstructionDS.Tables("mtInstructionRow").Rows
-                criteriastr = ""
                 bitVal = 0
                 criteriastr = GetCriteria(Instructionrow, bitVal)
                 NetLog.GlobalTrace("MTInstructionLib.MTInstruction.GetInstructions", "Criteriastr before GetWeighted Instruction" & criteriastr, NetLog.TRACE_LEVEL.Verbose, True, False, NetLog.LOG_ENTRY_TYPE.Information)
@@ -226,7 +224,7 @@ Imports System.Runtime.InteropServices
                     With dr
                         If .Item("weight") = i Then
                             NetLog.GlobalTrace("MTInstructionLib.MTInstruction.GetWeightedView", "Weight " & .Item("weight") & " criteria " & .Item("criteria") & " instruction " & .Item("instruction"), NetLog.TRACE_LEVEL.Verbose, True, False, NetLog.LOG_ENTRY_TYPE.Information)
-                            instructionStr.Append(("" & vbTab & instructionCount.ToString & ". ") + .Item("instruction"))
+                            instructionStr.Append((vbTab & instructionCount.ToString & ". ") + .Item("instruction"))
                             instructionCount = instructionCount + 1
                             ' The group header uses the criteria text of the last row found
                             ' with this weight. Numbering restarts at 1 for each group.
@@ -350,11 +348,11 @@ Imports System.Runtime.InteropServices
             ' FieldTypeEnum.
             Select Case UCase(fieldDesc)
                 Case UCase(m_FieldTypeDesc(1))
-                    Return "'20'"
+                    Return "'" & FieldTypeEnum.speaker & "'"
                 Case UCase(m_FieldTypeDesc(0))
-                    Return "'30'"
+                    Return "'" & FieldTypeEnum.workType & "'"
                 Case UCase(m_FieldTypeDesc(2))
-                    Return "'70'"
+                    Return "'" & FieldTypeEnum.entity & "'"
                 Case Else
                     Return ""
             End Select
@@ -387,26 +385,25 @@ Imports System.Runtime.InteropServices
 
 
         'assuming that we have one row per instrcution in the table
-        Dim temphDate As DateTime = New DateTime(1, 1, 1, 1, 1, 1, 1, DateTimeKind.Utc)
+        Dim updatedDate As DateTime
         Dim newRow As DataRow = WeightedDt.NewRow
-        Dim newDanys As Integer
+        Dim daysOld As Integer
         Try
             With newRow
                 .Item("weight") = BitVal
                 .Item("Criteria") = criteriaStr
-                .Item("instruction") = instructionRow("instructionDbradatro")
-                temphDate = CDate(instructionRow("updatedDate"))
-                newDanys = (Now() - temphDate).Days
-                .Item("instruction") = FormatLongString(instructionRow("instructionDbradatro"), newDanys < m_NewDays)
+                updatedDate = CDate(instructionRow("updatedDate"))
+                daysOld = (Now() - updatedDate).Days
+                .Item("instruction") = FormatLongString(instructionRow("instructionDbradatro"), daysOld < m_NewDays)
                 ' TimeSpan.Days counts whole days only, so with the default NewDays of 3 an
                 ' instruction updated 2 days 23 hours ago is 2 days old and gets the NEW flag,
                 ' while one updated exactly 3 days ago does not. updatedDate is parsed with
                 ' CDate under the current culture.
-                If newDanys < m_NewDays Then
+                If daysOld < m_NewDays Then
                     .Item("instruction") = "       NEW ! " + .Item("instruction")
                     Me.HasNewInstructions = True
                 End If
-                .Item("instruction") += " Updated: (" & temphDate.ToShortDateString & ")" & vbCr
+                .Item("instruction") += " Updated: (" & updatedDate.ToShortDateString & ")" & vbCr
                 WeightedDt.Rows.Add(newRow)
             End With
 
