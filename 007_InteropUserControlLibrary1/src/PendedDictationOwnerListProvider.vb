@@ -19,7 +19,6 @@ Imports DotNetTraceLibrary.NetLog
 
     Public Sub LoadData(fileName As String)
         Try
-            Dim ownerTable As DataTable
             Dim responseXmlDoc As XmlDocument
             Dim dictationOwnerXmlDoc As XmlDocument
 
@@ -35,7 +34,6 @@ Imports DotNetTraceLibrary.NetLog
             ' handles it.
             dictationOwnerXmlDoc.LoadXml(responseXmlDoc.SelectSingleNode("InfoResponse/dictationOwner").OuterXml)
             Me.m_DataSet = MyBase.GetDataSetFromXMLDoc(dictationOwnerXmlDoc, "PendedDictationOwners")
-            ownerTable = Me.m_DataSet.Tables("dictationOwnerRow")
         Catch ex As Exception
             ' Failures are only logged as a warning. The previously loaded dataset, or Nothing, is
             ' kept.
