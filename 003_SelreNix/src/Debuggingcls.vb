@@ -35,7 +35,7 @@ Public Class Debuggingcls
     Dim m_debuggingDefaultValues() As String = {"N", "N", "3", "2", "Response", "2", "Y"}
     ''' <summary>
     ''' The order must match EInstitutionFields, because GetInstitutionValue and the property
-    ''' setters index by that enum. Index 4 ("url") is also read directly by createinfoServerTable.
+    ''' setters index by that enum. createinfoServerTable also reads the url entry.
     ''' </summary>
     Dim institutionFields() As String = {"locationID", "institutionID", "directoryName", _
                                          "name", "url"}
@@ -60,8 +60,8 @@ Public Class Debuggingcls
             ' Writes only the Debugging and Institution tables, under the root element
             ' "InfoResponse".
             Dim ds As New DataSet(rootNode)
-            ds.Tables.Add(CreateSingleRowTable(tableNames(1), m_debuggingFields, m_debuggingDefaultValues))
-            ds.Tables.Add(CreateSingleRowTable(tableNames(0), institutionFields, institutionDefaultValues))
+            ds.Tables.Add(CreateSingleRowTable(tableNames(ETableNames.Debugging), m_debuggingFields, m_debuggingDefaultValues))
+            ds.Tables.Add(CreateSingleRowTable(tableNames(ETableNames.Institution), institutionFields, institutionDefaultValues))
             ds.WriteXml(AppPath & DebugFileName)
         Catch ex As Exception
             NetLog.GlobalErrorsLog("SelreNix.Debuggingcls.createDebugconfigFile", NetLog.ErrorMessage(ex))
@@ -130,12 +130,12 @@ Public Class Debuggingcls
                 ' "2", only Response2.xml gets the Institution table.
                 If InstitutionIndex = curInfoServer + 1 Then
                     '1. create the institutionASP file if the institutionIndex == current curl
-                    ds.Tables.Add(CreateSingleRowTable(tableNames(0), institutionFields, institutionDefaultValues))
+                    ds.Tables.Add(CreateSingleRowTable(tableNames(ETableNames.Institution), institutionFields, institutionDefaultValues))
                     NetLog.GlobalTrace("SelreNix.Debuggingcls.CreateInfoServerFiles", "Writing response with institution")
                 End If
                 NetLog.GlobalTrace("SelreNix.Debuggingcls.CreateInfoServerFiles", "writing response file")
                 ' Every file gets the same InfoServer table, holding one row per info server.
-                ds.Tables.Add(createinfoServerTable(tableNames(2), m_InfoServerFields))
+                ds.Tables.Add(createinfoServerTable(tableNames(ETableNames.InfoServer), m_InfoServerFields))
                 ds.WriteXml(AppPath & AllResponseFileName & (curInfoServer + 1).ToString & ".xml")
 
             Next
@@ -325,7 +325,7 @@ Public Class Debuggingcls
                 ' Ids run from "1" to InfoServerCnt as strings. Every row gets the same URL, taken
                 ' from the url entry of institutionDefaultValues.
                 dr("infoServerid") = (index + 1).ToString
-                dr("infoServerURL") = institutionDefaultValues(4)
+                dr("infoServerURL") = institutionDefaultValues(EInstitutionFields.url)
                 t.Rows.Add(dr)
             Next
             Return t
@@ -458,7 +458,6 @@ Public Class Debuggingcls
     Public Property InfoServerCnt() As Integer
         Get
             Try
-                Dim x As Integer = 0
                 GetDebugDataset()
                 ' The stored string is converted to Integer here. A value that does not convert is
                 ' logged and the property returns 0, and then the loops over response files do not
