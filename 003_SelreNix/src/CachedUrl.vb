@@ -91,7 +91,7 @@ Public Class CachedUrl
                     Return True
                 End If
             Catch ex As Exception
-                GlobalErrorsLog("SelreNix.AllServletURL.UseCachedURLS", ErrorMessage(ex))
+                GlobalErrorsLog("SelreNix.CachedUrl.UseCachedURLS", ErrorMessage(ex))
             End Try
         End Get
 
@@ -105,14 +105,14 @@ Public Class CachedUrl
             Try
                 m_RetrievedInstitutionURL = value
             Catch ex As Exception
-                GlobalErrorsLog("SelreNix.CachedUrl.RetrievedInstitutionURL", ErrorMessage(ex))
+                GlobalErrorsLog("SelreNix.CachedUrl.AttemptedRetrieval", ErrorMessage(ex))
             End Try
         End Set
         Get
             Try
                 Return m_RetrievedInstitutionURL
             Catch ex As Exception
-                GlobalErrorsLog("SelreNix.CachedUrl.RetrievedInstitutionURL", ErrorMessage(ex))
+                GlobalErrorsLog("SelreNix.CachedUrl.AttemptedRetrieval", ErrorMessage(ex))
             End Try
 
         End Get
@@ -164,7 +164,7 @@ Public Class CachedUrl
             MsgBox(realmName & " is not valid realm")
         End If
 
-        If Not CachedDateSetExists() Then
+        If Not CachedDataSetExists() Then
             InitializeCache()
         End If
 
@@ -174,10 +174,10 @@ Public Class CachedUrl
         Try
             cachedRows = UrlCacheDataset.Tables(m_URLTableName).Select(DBURLSelectForInstitutionSql)
         Catch ex As NullReferenceException
-            GlobalErrorsLog("SelreNix.CachedUrl.GetURLFromCache", ex)
+            GlobalErrorsLog("SelreNix.CachedUrl.GetCachedRows", ex)
 
         Catch ex As Exception
-            GlobalErrorsLog("SelreNix.CachedUrl.GetURLFromCache", ex)
+            GlobalErrorsLog("SelreNix.CachedUrl.GetCachedRows", ex)
         End Try
 
         Return cachedRows
@@ -280,11 +280,11 @@ Public Class CachedUrl
     ''' True only when a table named by m_URLTableName is loaded. Any other table in the dataset
     ''' does not count.
     ''' </summary>
-    Private Function CachedDateSetExists() As Boolean
+    Private Function CachedDataSetExists() As Boolean
         Try
             Return UrlCacheDataset.Tables.IndexOf(m_URLTableName) >= 0
         Catch ex As Exception
-            GlobalErrorsLog("SelreNix.CachedUrl.CachedDateSetExists", ErrorMessage(ex))
+            GlobalErrorsLog("SelreNix.CachedUrl.CachedDataSetExists", ErrorMessage(ex))
             Return False
         End Try
     End Function
@@ -450,30 +450,30 @@ Public Class CachedUrl
     ''' </summary>
     Private Function GetParameters(ByVal MethodName As String) As String()
 
-        Dim meth As Reflection.MethodInfo
+        Dim method As Reflection.MethodInfo
         Dim methods As Reflection.MethodInfo()
 
         methods = GetType(CachedUrl).GetMethods()
-        Dim aparam As Reflection.ParameterInfo
-        Dim pstring(-1) As String
+        Dim parameter As Reflection.ParameterInfo
+        Dim parameterNames(-1) As String
         Dim index As Integer
-        Dim apramarr As Reflection.ParameterInfo()
-        For Each meth In methods
-            If meth.Name = MethodName Then
-                apramarr = meth.GetParameters
-                ReDim pstring(apramarr.Length)
+        Dim methodParameters As Reflection.ParameterInfo()
+        For Each method In methods
+            If method.Name = MethodName Then
+                methodParameters = method.GetParameters
+                ReDim parameterNames(methodParameters.Length)
                 index = 0
-                For Each aparam In apramarr
-                    With aparam
-                        pstring(index) = .Name
+                For Each parameter In methodParameters
+                    With parameter
+                        parameterNames(index) = .Name
                         index = index + 1
                     End With
                 Next
-                Return pstring
+                Return parameterNames
             End If
         Next
-        ReDim pstring(0)
-        Return pstring
+        ReDim parameterNames(0)
+        Return parameterNames
 
 
     End Function
