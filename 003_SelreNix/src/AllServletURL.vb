@@ -193,7 +193,7 @@ Public Class AllServletURL
                 ' filtered table is named after its realm.
                 If Me.m_FilteredRealmTable Is Nothing OrElse Me.m_FilteredRealmTable.TableName <> realmName.ToString Then
                     NetLog.GlobalTrace("SelreNix.AllServletURL.GetNextUrl", " building m_FilteredRealmTable for " & realmName.ToString, , True)
-                    Dim objView As New DataView
+                    Dim objView As DataView
                     ' A file without an InfoServer table makes this Nothing. The resulting
                     ' exception is caught by the outer handler, and the function returns Nothing.
                     objView = Me.m_AllServletDataset.Tables("InfoServer").DefaultView
@@ -345,7 +345,7 @@ Public Class AllServletURL
                 AllServletDS = CreateInfoResponseDataset()
             End If
             NetLog.GlobalTrace("SelreNix.AllServletURL.RefreshListFromXML", "Before responseds.Tables(FilePath.InfoServerTableName)", , True)
-            If (responseDS.Tables.IndexOf(CStr((FilePath.InfoServerTableName))) >= 0) Then
+            If (responseDS.Tables.IndexOf(FilePath.InfoServerTableName) >= 0) Then
                 NetLog.GlobalTrace("SelreNix.AllServletURL.RefreshListFromXML", "Found " & Me.FilePath.InfoServerTableName, , True)
             Else
                 NetLog.GlobalTrace("SelreNix.AllServletURL.RefreshListFromXML", "Did not find " & Me.FilePath.InfoServerTableName, , True)
@@ -435,8 +435,7 @@ Public Class AllServletURL
     Public Function CreateTable(ByVal newTable As Realm) As DataTable
 
         Try
-            Dim tbl As New DataTable(newTable.ToString)
-            Return tbl
+            Return New DataTable(newTable.ToString)
         Catch ex As Exception
             NetLog.GlobalErrorsLog("SelreNix.AllServletURL.CreateTable", NetLog.ErrorMessage(ex))
         End Try
@@ -707,8 +706,7 @@ Public Class AllServletURL
     ''' </summary>
     Public Property url() As String
         Get
-            Dim urlstring As String = Me.m_url
-            Return urlstring
+            Return Me.m_url
 
         End Get
         Set(ByVal value As String)

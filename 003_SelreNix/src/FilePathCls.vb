@@ -104,9 +104,7 @@ Public Class FilePathCls
 
     Public ReadOnly Property InstitutionUrlPath() As String
         Get
-            Dim url As String
-            url = (AppPath & m_InstitutionUrlFileName)
-            Return url
+            Return AppPath & m_InstitutionUrlFileName
         End Get
     End Property
 
@@ -198,13 +196,13 @@ Public Class FilePathCls
             End If
              'Function Start
 
-            For Each DataRow As DataRow In aDataSet.Tables(tableName).Rows
+            For Each row As DataRow In aDataSet.Tables(tableName).Rows
                 ' Matching is case-sensitive and keeps first-seen order. Null cells turn into ""
                 ' and count as one value. Each row scans the list so far, so time grows with the
                 ' square of the row count.
-                If nameValuesCollections.IndexOf(DataRow(columnName).ToString()) < 0 Then
+                If nameValuesCollections.IndexOf(row(columnName).ToString()) < 0 Then
 
-                    nameValuesCollections.Add(DataRow(columnName).ToString())
+                    nameValuesCollections.Add(row(columnName).ToString())
                 End If
             Next
 
@@ -228,10 +226,8 @@ Public Class FilePathCls
 
     Public ReadOnly Property EditScriptClientIniPath() As String
         Get
-            Dim filePath As String
             Try
-                filePath = AppPath & EditScriptIniFileName
-                Return filePath
+                Return AppPath & EditScriptIniFileName
             Catch ex As Exception
                 NetLog.GlobalErrorsLog("SelreNix.FilePathCls.EditScriptClientIniPath", ErrorMessage(ex), ERROR_SEVERITY_TYPE.Error, False)
             End Try
