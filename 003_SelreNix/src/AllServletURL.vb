@@ -95,7 +95,7 @@ Public Class AllServletURL
                 End With
                 Return False
             Catch ex As Exception
-                NetLog.GlobalErrorsLog("SelreNix.AllServletURL.UseDebugReponses", NetLog.ErrorMessage(ex))
+                NetLog.GlobalErrorsLog("SelreNix.AllServletURL.UseReponsesfiles", NetLog.ErrorMessage(ex))
                 Return False
             End Try
         End Get
@@ -104,7 +104,7 @@ Public Class AllServletURL
     Public Sub logrealms2(ByVal realmrows() As DataRow)
         Try
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("SelreNix.AllServletURL.logrealms", NetLog.ErrorMessage(ex))
+            NetLog.GlobalErrorsLog("SelreNix.AllServletURL.logrealms2", NetLog.ErrorMessage(ex))
         End Try
     End Sub
 
@@ -163,7 +163,7 @@ Public Class AllServletURL
             End If
             Return xmlfile
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("SelreNix.AllServletURL.GetAllSErvletFromFile", NetLog.ErrorMessage(ex))
+            NetLog.GlobalErrorsLog("SelreNix.AllServletURL.GetAllSErvletStringFromFile", NetLog.ErrorMessage(ex))
             Return ""
         End Try
 
