@@ -32,8 +32,7 @@ Public Class HeaderCtl
 	End Enum
 
 	''' <summary>
-	''' Display order that SetupGrid applies through the literal displayIndex arguments to
-	''' ReDefineColumn.
+	''' Display order that SetupGrid applies through the displayIndex arguments to ReDefineColumn.
 	''' </summary>
 	Private Enum GridColumnDisplayIndexes
 		Bookmark 					= 0
@@ -319,14 +318,14 @@ Public Class HeaderCtl
 				ReDefineColumn("description", , , , True, , True, True)
 
 			End If
-			ReDefineColumn("bookmark", 34, 0, "#", True, , True)
-			ReDefineColumn("description", 341, 1, "Description", False, , True, , "errorDescription")
-			ReDefineColumn("severityDescription", 110, 2, "Severity", True, , True)
-			ReDefineColumn("deduction", 90, 3, "Deduction", True, , True, , , "MiddleCenter")
+			ReDefineColumn("bookmark", 34, GridColumnDisplayIndexes.Bookmark, "#", True, , True)
+			ReDefineColumn("description", 341, GridColumnDisplayIndexes.Description, "Description", False, , True, , "errorDescription")
+			ReDefineColumn("severityDescription", 110, GridColumnDisplayIndexes.SeverityDescription, "Severity", True, , True)
+			ReDefineColumn("deduction", 90, GridColumnDisplayIndexes.Deduction, "Deduction", True, , True, , , "MiddleCenter")
 
 			'redefine these columns to be invisible
-			ReDefineColumn("errorCriteriaID", , 5, , True, , False)
-			ReDefineColumn("bookmarkRoot", , 6, , True, , False)
+			ReDefineColumn("errorCriteriaID", , GridColumnDisplayIndexes.ErrorCriteriaID, , True, , False)
+			ReDefineColumn("bookmarkRoot", , GridColumnDisplayIndexes.BookmarkRoot, , True, , False)
 
 			'set the size of the comment column based on how wide the grid is
 			Dim commentWidth As Integer = GradingGrid.Width - _
@@ -336,7 +335,7 @@ Public Class HeaderCtl
 				GradingGrid.Columns("description").Width - _
 				GradingGrid.RowHeadersWidth - _
 				19
-			ReDefineColumn("comment", commentWidth, 4, "Comments", , , True, True)
+			ReDefineColumn("comment", commentWidth, GridColumnDisplayIndexes.Comment, "Comments", , , True, True)
 
 		Catch ex As Exception
 			GlobalErrorsLog("InteropQAReview.HeaderCtl.SetupGrid", ex, ERROR_SEVERITY_TYPE.Medium, True)
@@ -423,7 +422,6 @@ Public Class HeaderCtl
 			If backgroundColor = "white" Then column.DefaultCellStyle.BackColor = Color.White
 
 			If textAlign = "MiddleCenter" Then column.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
-			column = Nothing
 		Catch ex As Exception
 			GlobalErrorsLog("InteropQAReview.HeaderCtl.ReDefineColumn", ex, ERROR_SEVERITY_TYPE.Medium, False)
 		End Try
@@ -503,7 +501,6 @@ Public Class HeaderCtl
 			'set the new current cell; on Mono this move alone starts a blank row in the table
 			If Type.GetType("Mono.Runtime") Is Nothing Then GradingGrid.CurrentCell = GradingGrid.Rows(GradingGrid.NewRowIndex).Cells(GridColumnIndexes.Description)
 			m_IgnoreRowFocus = False	'restore focus event processing
-			drow = Nothing
 
 		Catch ex As Exception
 			GlobalErrorsLog("InteropQAReview.HeaderCtl.AddGridRowFromComboboxSelection", ex, ERROR_SEVERITY_TYPE.Medium, True)
@@ -518,7 +515,7 @@ Public Class HeaderCtl
 	Private Sub EditDescription(ByVal description As String)
 
 		Try
-			NetLog.GlobalTrace("InteropQAReview.HeaderCtl.EditRowFromCriteria", "Entering sub", TRACE_LEVEL.Normal, True, False, LOG_ENTRY_TYPE.Information)
+			NetLog.GlobalTrace("InteropQAReview.HeaderCtl.EditDescription", "Entering sub", TRACE_LEVEL.Normal, True, False, LOG_ENTRY_TYPE.Information)
 
 			' Clearing the description blanks every other cell of the row, including bookmark and
 			' bookmarkRoot. No bookmark event is raised here.
@@ -537,7 +534,7 @@ Public Class HeaderCtl
 			GradingGrid_UpdateScore()
 
 		Catch ex As Exception
-			GlobalErrorsLog("InteropQAReview.HeaderCtl.EditRowFromCriteria", ex, ERROR_SEVERITY_TYPE.Medium, True)
+			GlobalErrorsLog("InteropQAReview.HeaderCtl.EditDescription", ex, ERROR_SEVERITY_TYPE.Medium, True)
 		End Try
 
 	End Sub
@@ -573,7 +570,7 @@ Public Class HeaderCtl
 
 
 		Catch ex As Exception
-			GlobalErrorsLog("InteropQAReview.HeaderCtl.MatchGridValsToCriteria", ex, ERROR_SEVERITY_TYPE.Medium, False)
+			GlobalErrorsLog("InteropQAReview.HeaderCtl.MatchGridValsToDescription", ex, ERROR_SEVERITY_TYPE.Medium, False)
 		End Try
 
 	End Sub
@@ -669,10 +666,10 @@ Public Class HeaderCtl
 
 			If GradingGrid.CurrentRow Is Nothing Then Exit Sub
 			'reset the currentcell of the grid in order to commit the current edit
-			If (TypeOf (GradingGrid.CurrentRow.Cells(6).Value) Is System.DBNull) Then
+			If (TypeOf (GradingGrid.CurrentRow.Cells(GridColumnIndexes.Description).Value) Is System.DBNull) Then
 				rowIsBlank = True
 			Else
-				If (GradingGrid.CurrentRow.Cells(6).Value = String.Empty) Then
+				If (GradingGrid.CurrentRow.Cells(GridColumnIndexes.Description).Value = String.Empty) Then
 					rowIsBlank = True
 				End If
 			End If
@@ -916,9 +913,9 @@ Public Class HeaderCtl
 
 			'If the cell isn't a combobox, limit the text to 256 characters.
 			If TypeOf e.Control Is TextBox Then
-				Dim comboTextBox = CType(e.Control, TextBox)
+				Dim cellTextBox = CType(e.Control, TextBox)
 				' Text editors, such as the comment cell, accept at most 256 characters.
-				comboTextBox.MaxLength = 256
+				cellTextBox.MaxLength = 256
 			End If
 
 			If TypeOf e.Control Is ComboBox Then
@@ -961,7 +958,7 @@ Public Class HeaderCtl
 				m_AutoCompleteCombo.DroppedDown = False
 			End If
 		Catch ex As Exception
-			GlobalErrorsLog("InteropQAReview.HeaderCtl.GridComboKeyDown", ex, ERROR_SEVERITY_TYPE.Medium, False)
+			GlobalErrorsLog("InteropQAReview.HeaderCtl.m_AutoCompleteCombo_KeyDown", ex, ERROR_SEVERITY_TYPE.Medium, False)
 		End Try
 	End Sub
 
@@ -984,7 +981,7 @@ Public Class HeaderCtl
 				Return True
 			End If
 		Catch ex As Exception
-			GlobalErrorsLog("InteropQAReview.HeaderCtl.IsNavigationKey", ex, ERROR_SEVERITY_TYPE.Medium, False)
+			GlobalErrorsLog("InteropQAReview.HeaderCtl.IsNotNavigationKey", ex, ERROR_SEVERITY_TYPE.Medium, False)
 			Return True
 		End Try
 
@@ -992,9 +989,8 @@ Public Class HeaderCtl
 
 	Private Sub GradingGrid_CellEndEdit(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles GradingGrid.CellEndEdit
 		Try
-			' 6 is GridColumnIndexes.Description in the QAReview layout, the description combo
-			' column.
-			If e.ColumnIndex = 6 Then
+			' The description combo column of the QAReview layout.
+			If e.ColumnIndex = GridColumnIndexes.Description Then
 				UpdateAutocompleteComboBoxCell()
 			End If
 
@@ -1070,7 +1066,7 @@ Public Class HeaderCtl
 
 			' Tab, Left and Right are always handled here and return True, so the grid's own
 			' handling of these keys never runs. They move between cells in a fixed order instead.
-			If keyEventCode = 9 Or keyEventCode = 37 Or keyEventCode = 39 Then
+			If keyEventCode = Keys.Tab Or keyEventCode = Keys.Left Or keyEventCode = Keys.Right Then
 				'redirect tabevents.. combobox controls take tab events for access to edittext modes
 				'and the acc datagrid might pass tab through to another control.
 
@@ -1080,7 +1076,7 @@ Public Class HeaderCtl
 				End If
 
 				' Only Shift alone reverses Tab. Tab with Shift plus another modifier moves right.
-				If (ModifierKeys = Keys.Shift And keyEventCode = 9) Or (keyEventCode = 37) Then
+				If (ModifierKeys = Keys.Shift And keyEventCode = Keys.Tab) Or (keyEventCode = Keys.Left) Then
 					'Execute logic for SHIFT+TAB Key or no shift + Left Arrow
 					GradingGrid.CurrentCell = GradingGrid_GetCellLeft()
 				Else
@@ -1419,7 +1415,7 @@ Public Class HeaderCtl
 	''' </summary>
 	Property Mode() As Integer
 		Get
-			If IsNothing(m_Mode) Then Return QAMode.QAReview Else Return CType(m_Mode, QAMode)
+			If IsNothing(m_Mode) Then Return QAMode.QAReview Else Return m_Mode
 		End Get
 		Set(ByVal value As Integer)
 			m_Mode = CType(value, QAMode)
