@@ -222,9 +222,8 @@ Partial Public Class v10MTReviewGridCtl
     Private Const MTREVIEWGRID_UTTERANCEID_COLUMN_DEFAULT As String = "0"
 
     ''' <summary>
-    ''' Width of the zero-padded sort key, e.g. 42 becomes 0000042. LoadGridXML pads loaded rows
-    ''' with its own constant of the same value. The two must stay equal, or loaded and newly added
-    ''' rows sort differently.
+    ''' Width of the zero-padded sort key, e.g. 42 becomes 0000042. LoadGridXML pads loaded rows to
+    ''' the same width, so loaded and newly added rows sort alike.
     ''' </summary>
     Private Const MTREVIEWGRID_BOOKMARKNUMBERTEXT_LENGTH As Integer = 7
 
@@ -723,7 +722,7 @@ Partial Public Class v10MTReviewGridCtl
             Return newDataSet
 
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.CreateMTReviewTable", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, False)
+            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.CreateMTReviewDataTable", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, False)
 
             Return New DataSet
 
@@ -761,7 +760,7 @@ Partial Public Class v10MTReviewGridCtl
             'Update the control because we have made a big change to it
             MTReviewGrid.Update()
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.InternalClearGridData", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, True)
+            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.InternalClearDataGrid", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, True)
         End Try
 
     End Sub
@@ -788,7 +787,7 @@ Partial Public Class v10MTReviewGridCtl
             lblNotificationValue.Visible = False
 
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.ClearGridData", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, True)
+            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.ClearDataGrid", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, True)
         End Try
 
     End Sub
@@ -1045,7 +1044,6 @@ Partial Public Class v10MTReviewGridCtl
 
     Public Sub LoadGridXML()
         'Loads the MT Review Grid data from the Designated MT Review XML file.
-        Const NUMBER_OF_DIGITS_TO_PAD_WITH_ZEROS As Integer = 7
 
         Dim rowCollection As DataRowCollection
         Dim dataRow As DataRow
@@ -1083,10 +1081,9 @@ Partial Public Class v10MTReviewGridCtl
                 ' Bookmark numbers are strings, so they are padded to a fixed width before
                 ' sorting. For example, 9 becomes 0000009 and sorts before 0000010, where plain
                 ' text would put 10 before 9. Numbers longer than seven digits are left as they
-                ' are and no longer sort by value. The width must equal
-                ' MTREVIEWGRID_BOOKMARKNUMBERTEXT_LENGTH, which is used for rows added later, so
-                ' loaded and new rows order the same way.
-                dataRow.Item(GRIDDATA_BOOKMARKNUMBERTEXT_COLUMN) = dataRow.Item(GRIDDATA_BOOKMARKNUMBER_COLUMN).ToString.PadLeft(NUMBER_OF_DIGITS_TO_PAD_WITH_ZEROS, CType("0", Char))
+                ' are and no longer sort by value. Rows added later are padded to the same width,
+                ' so loaded and new rows order the same way.
+                dataRow.Item(GRIDDATA_BOOKMARKNUMBERTEXT_COLUMN) = dataRow.Item(GRIDDATA_BOOKMARKNUMBER_COLUMN).ToString.PadLeft(MTREVIEWGRID_BOOKMARKNUMBERTEXT_LENGTH, "0"c)
             Next
 
             'Clear the MT Review Grid before adding the data to it.
@@ -1126,7 +1123,7 @@ Partial Public Class v10MTReviewGridCtl
             'Update the control because we have made a big change to it
             MTReviewGrid.Update()
             If (MTReviewGrid.Rows.Count > 0) Then
-                MTReviewGrid.Rows(0).Cells(1).Selected = True
+                MTReviewGrid.Rows(0).Cells(MTReviewDisplayColumnIndexes.MTReviewCodeDescription).Selected = True
             End If
 
             'Set the bookmark Id to last BookmarkNumber in the MTReview grid.
@@ -1336,7 +1333,7 @@ Partial Public Class v10MTReviewGridCtl
             dataGridRow.Cells(MTREVIEWGRID_UTTERANCEID_COLUMN).Value = MTREVIEWGRID_UTTERANCEID_COLUMN_DEFAULT
             dataGridRow.Cells(MTREVIEWGRID_UTTERANCEVERSION_COLUMN).Value = m_UtteranceVersion
             ' Example: bookmark 7 gets the sort key 0000007.
-            dataGridRow.Cells(MTREVIEWGRID_BOOKMARKNUMBERTEXT_COLUMN).Value = m_LastUsedRowID.ToString().PadLeft(MTREVIEWGRID_BOOKMARKNUMBERTEXT_LENGTH, CType("0", Char))
+            dataGridRow.Cells(MTREVIEWGRID_BOOKMARKNUMBERTEXT_COLUMN).Value = m_LastUsedRowID.ToString().PadLeft(MTREVIEWGRID_BOOKMARKNUMBERTEXT_LENGTH, "0"c)
             ' During a score revision the caller's comments are replaced with the fixed revision
             ' note.
             If m_Mode = MTMode.RDRCorrection Then
@@ -1362,7 +1359,7 @@ Partial Public Class v10MTReviewGridCtl
             RaiseEvent CreateBookmark(bookmarkName, bookmarkText, correctedText)
 
             'Move to the review code cell of the new row.
-            MTReviewGrid.CurrentCell = MTReviewGrid.Rows(rowIndex).Cells(1)
+            MTReviewGrid.CurrentCell = MTReviewGrid.Rows(rowIndex).Cells(MTReviewDisplayColumnIndexes.MTReviewCodeDescription)
 
             m_IgnoreRowFocus = False
             dataRow = Nothing
@@ -1566,7 +1563,7 @@ Partial Public Class v10MTReviewGridCtl
             MTReviewGrid.AllowUserToDeleteRows = False
             MTReviewGrid.Refresh()
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.RemoveNewMTRCEntriesFromGridAndDoc", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, True)
+            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.DisableNewModificationsToMTRCGrid", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, True)
         End Try
 
     End Sub
@@ -1587,7 +1584,7 @@ Partial Public Class v10MTReviewGridCtl
             ' indexing row 0 throws, and the catch returns the default False so the key goes on
             ' unhandled.
             If MTReviewGrid.CurrentCell Is Nothing Then
-                MTReviewGrid.CurrentCell = MTReviewGrid.Rows(0).Cells(0)
+                MTReviewGrid.CurrentCell = MTReviewGrid.Rows(0).Cells(MTReviewDisplayColumnIndexes.BookmarkNumber)
             End If
             If m_Mode = MTMode.RDR Then
                 ' WParam carries the virtual key code without modifier bits, so Shift is read
@@ -1649,20 +1646,20 @@ Partial Public Class v10MTReviewGridCtl
                         UpdateAutoCompleteComboBoxCell(RevertBack:=False)
                     End If
                     'if backspace and content is empty or 1 character long or all text is just selected text
-                    Dim TextBox As ComboBox
-                    TextBox = m_AutoCompleteCombo
+                    Dim codeCombo As ComboBox
+                    codeCombo = m_AutoCompleteCombo
                     ' When Backspace or Delete is about to empty the combo text (one character
                     ' left, or all text selected), the list is dropped open so every code is
                     ' offered again.
-                    If ((Me.ActiveControl.ToString = TextBox.ToString) And _
+                    If ((Me.ActiveControl.ToString = codeCombo.ToString) And _
                         (keyMessage = Keys.Back) And _
-                        ((TextBox.Text.Length <= 1) Or _
-                        (TextBox.Text.Length = TextBox.SelectedText.Length))) _
-                        Or ((TextBox.Text.Length = TextBox.SelectedText.Length) _
+                        ((codeCombo.Text.Length <= 1) Or _
+                        (codeCombo.Text.Length = codeCombo.SelectedText.Length))) _
+                        Or ((codeCombo.Text.Length = codeCombo.SelectedText.Length) _
                         And (keyMessage = Keys.Delete)) Then
-                        TextBox.DroppedDown = True
+                        codeCombo.DroppedDown = True
                     End If
-                    TextBox = Nothing
+                    codeCombo = Nothing
                 ElseIf keyMessage = Keys.Delete Then
                     ' Only one row may be deleted at a time, so the host receives exactly one
                     ' DeleteBookmark.
@@ -2066,7 +2063,7 @@ Partial Public Class v10MTReviewGridCtl
                 m_AutoCompleteCombo.DroppedDown = False
             End If
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.GridComboKeyDown", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, False)
+            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.m_AutoCompleteCombo_KeyDown", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, False)
         End Try
 
     End Sub
@@ -2149,7 +2146,7 @@ Partial Public Class v10MTReviewGridCtl
                 MTReviewGrid.CurrentRow.Cells(MTREVIEWGRID_BOOKMARKROOT_COLUMN).Value = BKMKPREFIX
                 MTReviewGrid.CurrentRow.Cells(MTREVIEWGRID_UTTERANCEID_COLUMN).Value = MTREVIEWGRID_UTTERANCEID_COLUMN_DEFAULT
                 MTReviewGrid.CurrentRow.Cells(MTREVIEWGRID_UTTERANCEVERSION_COLUMN).Value = m_UtteranceVersion
-                MTReviewGrid.CurrentRow.Cells(MTREVIEWGRID_BOOKMARKNUMBERTEXT_COLUMN).Value = m_LastUsedRowID.ToString().PadLeft(MTREVIEWGRID_BOOKMARKNUMBERTEXT_LENGTH, CType("0", Char))
+                MTReviewGrid.CurrentRow.Cells(MTREVIEWGRID_BOOKMARKNUMBERTEXT_COLUMN).Value = m_LastUsedRowID.ToString().PadLeft(MTREVIEWGRID_BOOKMARKNUMBERTEXT_LENGTH, "0"c)
                 If m_Mode = MTMode.RDRCorrection Then
                     MTReviewGrid.CurrentRow.Cells(MTREVIEWGRID_COMMENT_COLUMN).Value = ADDED_DURING_RDR_CORRECTION
                 End If
@@ -2199,7 +2196,7 @@ Partial Public Class v10MTReviewGridCtl
             End If
 
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.IsNavigationKey", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, False)
+            NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.IsNotNavigationKey", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, False)
             Return True
         End Try
 
