@@ -3,8 +3,6 @@ Option Explicit On
 Imports System.Xml
 Imports DotNetTraceLibrary.NetLog
 Imports System.Windows
-Imports System.EventArgs
-Imports System.Object
 
 
 Imports Microsoft.InteropFormTools
@@ -96,7 +94,7 @@ Partial Public Class CriteriaForm
         Try
             txtDictated.Focus()
         Catch ex As Exception
-            GlobalErrorsLog("InteropQAReview.CriteriaForm.setcombofocus", ex, ERROR_SEVERITY_TYPE.HIGH, False)
+            GlobalErrorsLog("InteropQAReview.CriteriaForm.setDictatedtxtfocus", ex, ERROR_SEVERITY_TYPE.HIGH, False)
         End Try
     End Sub
 

@@ -2,7 +2,6 @@ Option Strict On
 Option Explicit On
 
 Imports System.Runtime.InteropServices
-Imports Microsoft.InteropFormTools
 Imports System.Xml
 Imports DotNetTraceLibrary
 
@@ -79,7 +78,7 @@ Public Class RDRReviewerList
             m_ComboItems = New List(Of String)
             m_ComboItems.Add("All")
             For Each reviewerNode As XmlNode In reviewerList
-                Dim description As String = TranscriptionistDescription(reviewerNode)
+                Dim description As String = ReviewerDescription(reviewerNode)
                 login = NodeText(reviewerNode.SelectSingleNode("login"))
                 NetLog.GlobalTrace("InteropQAReview.RDRReviewerList.Init", "Adding key: " & description & ". Login: " & login, NetLog.TRACE_LEVEL.DETAILED, True, False, NetLog.LOG_ENTRY_TYPE.INFORMATION)
                 ' The map is keyed by description and is never cleared, so a repeated
@@ -102,7 +101,7 @@ Public Class RDRReviewerList
             ' bad node stopped the loop.
             Dim keyValuePairList As New Text.StringBuilder()
             For Each kvp As KeyValuePair(Of String, String) In Me.m_LoginList
-                keyValuePairList.Append("RDRTranscriptionistList.Init" & vbTab & kvp.Key & ": " & kvp.Value)
+                keyValuePairList.Append("RDRReviewerList.Init" & vbTab & kvp.Key & ": " & kvp.Value)
             Next
             NetLog.GlobalTrace("InteropQAReview.RDRReviewerList.Init", _
                                "Error occurred." & vbCrLf & "KeyValuePairs:" & vbCrLf & keyValuePairList.ToString(), NetLog.TRACE_LEVEL.DETAILED, True, False, NetLog.LOG_ENTRY_TYPE.INFORMATION)
@@ -146,11 +145,11 @@ Public Class RDRReviewerList
     ''' A)". Missing child elements add empty text, so two people with no data give the same
     ''' key.
     ''' </summary>
-    Private Function TranscriptionistDescription(ByVal transcriptionistNode As XmlNode) As String
-        Return NodeText(transcriptionistNode.SelectSingleNode("lastName")) & _
-            ", " & NodeText(transcriptionistNode.SelectSingleNode("firstName")) & _
-            " (Login: " & NodeText(transcriptionistNode.SelectSingleNode("login")) & _
-            ", " & NodeText(transcriptionistNode.SelectSingleNode("billingGroupDescription")) & ")"
+    Private Function ReviewerDescription(ByVal reviewerNode As XmlNode) As String
+        Return NodeText(reviewerNode.SelectSingleNode("lastName")) & _
+            ", " & NodeText(reviewerNode.SelectSingleNode("firstName")) & _
+            " (Login: " & NodeText(reviewerNode.SelectSingleNode("login")) & _
+            ", " & NodeText(reviewerNode.SelectSingleNode("billingGroupDescription")) & ")"
     End Function
 
     ''' <summary>
@@ -159,12 +158,11 @@ Public Class RDRReviewerList
     Private Function NodeText(ByVal node As XmlNode) As String
         Dim text As String = ""
         Try
-            text = ""
             If Not IsNothing(node) Then
                 text = node.InnerText
             End If
         Catch ex As Exception
-            NetLog.GlobalErrorsLog("InteropQAReview.RDRTranscriptionistList.NodeText", ex, NetLog.ERROR_SEVERITY_TYPE.NOT_SPECIFIED, False)
+            NetLog.GlobalErrorsLog("InteropQAReview.RDRReviewerList.NodeText", ex, NetLog.ERROR_SEVERITY_TYPE.NOT_SPECIFIED, False)
         Finally
             If IsNothing(text) Then text = ""
         End Try
@@ -330,7 +328,6 @@ Public Class RDRTranscriptionistList
     Private Function NodeText(ByVal node As XmlNode) As String
         Dim text As String = ""
         Try
-            text = ""
             If Not IsNothing(node) Then
                 text = node.InnerText
             End If
