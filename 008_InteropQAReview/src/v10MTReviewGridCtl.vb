@@ -531,15 +531,15 @@ Partial Public Class v10MTReviewGridCtl
                 columnColor = Color.LightGray                          'Read only cells should be gray to provide a visual cue
             End If
 
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_BOOKMARKNUMBER_COLUMN, True, "#", 34, 0, True, columnColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_BOOKMARKNUMBER_COLUMN, True, "#", 34, MTReviewDisplayColumnIndexes.BookmarkNumber, True, columnColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, MTReviewGrid.DefaultCellStyle.Alignment)
             'Add a new column for the MTReviewCodeDescription field of MT Review Grid.
             'It is a read only text column in RDR mode and a combobox column otherwise.
             If m_Mode = MTMode.RDR Then
-                AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_MTREVIEWCODEDESCRIPTION_COLUMN, True, "MT Review Code", 300, 1, True, MTReviewGrid.DefaultCellStyle.BackColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
+                AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_MTREVIEWCODEDESCRIPTION_COLUMN, True, "MT Review Code", 300, MTReviewDisplayColumnIndexes.MTReviewCodeDescription, True, MTReviewGrid.DefaultCellStyle.BackColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
             Else
                 ' The combo items are copied from the criteria list when the column is built, so
                 ' InitCriteria must run before InitDisplay or the list is empty.
-                AddComboBoxColumn(MTReviewGrid, MTREVIEWGRID_MTREVIEWCODEDESCRIPTION_COLUMN, True, "MT Review Code", 300, 1, False, MTReviewGrid.DefaultCellStyle.BackColor, DataGridViewTriState.True, m_MTReviewCriteriaList)
+                AddComboBoxColumn(MTReviewGrid, MTREVIEWGRID_MTREVIEWCODEDESCRIPTION_COLUMN, True, "MT Review Code", 300, MTReviewDisplayColumnIndexes.MTReviewCodeDescription, False, MTReviewGrid.DefaultCellStyle.BackColor, DataGridViewTriState.True, m_MTReviewCriteriaList)
             End If
             'Add a new text column for the Deduction field of MT Review Grid.
             If m_Mode = MTMode.RDR Then
@@ -547,21 +547,21 @@ Partial Public Class v10MTReviewGridCtl
             Else
                 columnColor = Color.LightGray                          'Read only cells should be gray to provide a visual cue
             End If
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_DEDUCTION_COLUMN, True, MTREVIEWGRID_DEDUCTION_COLUMN, 100, 2, True, columnColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, DataGridViewContentAlignment.MiddleCenter)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_DEDUCTION_COLUMN, True, MTREVIEWGRID_DEDUCTION_COLUMN, 100, MTReviewDisplayColumnIndexes.Deduction, True, columnColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, DataGridViewContentAlignment.MiddleCenter)
             'Add a new text column for the Reviewer field of MT Review Grid.
             If m_Mode = MTMode.RDR Then
                 columnColor = MTReviewGrid.DefaultCellStyle.BackColor
             Else
                 columnColor = Color.LightGray                          'Read only cells should be gray to provide a visual cue
             End If
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_REVIEWER_COLUMN, True, MTREVIEWGRID_REVIEWER_COLUMN, 190, 3, True, columnColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_REVIEWER_COLUMN, True, MTREVIEWGRID_REVIEWER_COLUMN, 190, MTReviewDisplayColumnIndexes.Reviewer, True, columnColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
             'Add a new text column for the Reviewee field of MT Review Grid.
             If m_Mode = MTMode.RDR Then
                 columnColor = MTReviewGrid.DefaultCellStyle.BackColor
             Else
                 columnColor = Color.LightGray                          'Read only cells should be gray to provide a visual cue
             End If
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_REVIEWEE_COLUMN, True, MTREVIEWGRID_REVIEWEE_COLUMN, 190, 4, True, columnColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_REVIEWEE_COLUMN, True, MTREVIEWGRID_REVIEWEE_COLUMN, 190, MTReviewDisplayColumnIndexes.Reviewee, True, columnColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
             'Add a new Text column for the Comment field of MT Review Grid.
             If m_Mode = MTMode.RDR Then
                 maxWrapMode = True  'Comments are read only in RDR mode
@@ -576,22 +576,22 @@ Partial Public Class v10MTReviewGridCtl
             ' headers, and 25 more pixels. Example: a 1556-pixel grid with 41-pixel row headers
             ' gives 1556 - 814 - 41 - 25 = 676. The fixed widths in this sum must match those
             ' passed to the columns above.
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_COMMENT_COLUMN, True, MTREVIEWGRID_COMMENT_COLUMN, width, 5, maxWrapMode, MTReviewGrid.DefaultCellStyle.BackColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_COMMENT_COLUMN, True, MTREVIEWGRID_COMMENT_COLUMN, width, MTReviewDisplayColumnIndexes.Comment, maxWrapMode, MTReviewGrid.DefaultCellStyle.BackColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
             'Add a new text column for the MTReviewCriteriaID field of MT Review Grid.
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_MTREVIEWCRITERIAID_COLUMN, False, "Criteria ID", 0, 6, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_MTREVIEWCRITERIAID_COLUMN, False, "Criteria ID", 0, MTReviewDisplayColumnIndexes.MTReviewCriteriaID, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, MTReviewGrid.DefaultCellStyle.Alignment)
             'Add a new text column for the SeverityDescription field of MT Review Grid.
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_SEVERITYDESCRIPTION_COLUMN, False, "Error Severity", 0, 7, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 256, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_SEVERITYDESCRIPTION_COLUMN, False, "Error Severity", 0, MTReviewDisplayColumnIndexes.SeverityDescription, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 256, MTReviewGrid.DefaultCellStyle.Alignment)
             'Add a new text column for the Bookmark Root field of MT Grading Grid.
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_BOOKMARKROOT_COLUMN, False, "Bookmark Root", 0, 8, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 256, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_BOOKMARKROOT_COLUMN, False, "Bookmark Root", 0, MTReviewDisplayColumnIndexes.BookmarkRoot, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 256, MTReviewGrid.DefaultCellStyle.Alignment)
             'Add a new text column for the UtteranceId field of MT Review Grid.
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_UTTERANCEID_COLUMN, False, "Utterance ID", 0, 9, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_UTTERANCEID_COLUMN, False, "Utterance ID", 0, MTReviewDisplayColumnIndexes.UtteranceID, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, MTReviewGrid.DefaultCellStyle.Alignment)
             'Add a new text column for the UtteranceVersion field of MT Review Grid.
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_UTTERANCEVERSION_COLUMN, False, "Utterance Version", 0, 10, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_UTTERANCEVERSION_COLUMN, False, "Utterance Version", 0, MTReviewDisplayColumnIndexes.UtteranceVersion, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, MTReviewGrid.DefaultCellStyle.Alignment)
             'Add a new text column for the BookmarkNumberText field of MT Review Grid - used for sorting.
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_BOOKMARKNUMBERTEXT_COLUMN, False, "Bookmark Number Text", 0, 11, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_BOOKMARKNUMBERTEXT_COLUMN, False, "Bookmark Number Text", 0, MTReviewDisplayColumnIndexes.BookmarkNumberText, True, MTReviewGrid.DefaultCellStyle.BackColor, MTReviewGrid.DefaultCellStyle.WrapMode, 32, MTReviewGrid.DefaultCellStyle.Alignment)
             'Add new text columns for the originalText and correctedText fields of MT Review Grid.  These hold the text used for bookmarking.
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_ORIGINALTEXT_COLUMN, False, "Orginal Text", 190, 12, True, MTReviewGrid.DefaultCellStyle.BackColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
-            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_CORRECTEDTEXT_COLUMN, False, "Corrected Text", 190, 13, True, MTReviewGrid.DefaultCellStyle.BackColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_ORIGINALTEXT_COLUMN, False, "Orginal Text", 190, MTReviewDisplayColumnIndexes.originalText, True, MTReviewGrid.DefaultCellStyle.BackColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
+            AddTextBoxColumn(MTReviewGrid, MTREVIEWGRID_CORRECTEDTEXT_COLUMN, False, "Corrected Text", 190, MTReviewDisplayColumnIndexes.correctedText, True, MTReviewGrid.DefaultCellStyle.BackColor, DataGridViewTriState.True, 256, MTReviewGrid.DefaultCellStyle.Alignment)
 
         Catch ex As Exception
             NetLog.GlobalErrorsLog("InteropQAReview.v10MTReviewGridCtl.SetupMTReviewGrid", ex, NetLog.ERROR_SEVERITY_TYPE.CRITICAL, True)
