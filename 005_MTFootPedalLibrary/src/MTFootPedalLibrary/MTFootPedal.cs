@@ -7,15 +7,15 @@ using USBFootPedalLibrary;
 namespace MTFootPedalLibrary
 {
     [ClassInterface(ClassInterfaceType.None)]
-    [Guid("94AE2984-F1F0-4050-A3CC-3885246E7070")]
+    [Guid(MTFootPedal.ClassId)]
     [ComSourceInterfaces("MTFootPedalLibrary.MTFootPedal+__MTFootPedal")]
     [ProgId("MTFootPedalLibrary.MTFootPedal.10")]
-    [ComClass("94AE2984-F1F0-4050-A3CC-3885246E7070", "839E89C5-2A4C-4914-9CE3-38C0BDCE97A4", "A0AD307E-DFA7-4D27-BC23-6D07E8F6DCC0")]
+    [ComClass(MTFootPedal.ClassId, MTFootPedal.InterfaceId, MTFootPedal.EventsId)]
     public partial class MTFootPedal : MTFootPedal._MTFootPedal
     {
         /// <summary>
-        /// These three GUIDs must match the ComClass attribute and the two interface Guid
-        /// attributes; changing any of them breaks COM clients that are already registered.
+        /// The COM identity of the class, its interface and its events, which the attributes take
+        /// from here; changing any of them breaks COM clients that are already registered.
         /// </summary>
         public const string ClassId = "94AE2984-F1F0-4050-A3CC-3885246E7070";
 
@@ -59,7 +59,7 @@ namespace MTFootPedalLibrary
         }
 
         [ComVisible(true)]
-        [Guid("839E89C5-2A4C-4914-9CE3-38C0BDCE97A4")]
+        [Guid(MTFootPedal.InterfaceId)]
         public interface _MTFootPedal
         {
             /// <summary>
@@ -74,7 +74,7 @@ namespace MTFootPedalLibrary
         }
 
         [ComVisible(true)]
-        [Guid("A0AD307E-DFA7-4D27-BC23-6D07E8F6DCC0")]
+        [Guid(MTFootPedal.EventsId)]
         [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
         public interface __MTFootPedal
         {
