@@ -6,10 +6,10 @@ Imports System.IO
 Imports System.Runtime.InteropServices
 
 ''' <summary>
-''' The GUIDs here repeat the constants below. Changing either breaks COM clients that were
+''' The COM identity comes from the constants below. Changing them breaks COM clients that were
 ''' registered against them.
 ''' </summary>
-<ProgId("MTInstructionLib.MTInstruction.10"), ComClass("9132A4D0-3393-48BA-9CBB-9F2DCAF5140B", "08CF2BA1-ACFF-450D-9F8F-4BD46A9899A3", "83C43FF2-E499-4060-BDA1-B494E83E14A3")> Public Class MTInstruction
+<ProgId("MTInstructionLib.MTInstruction.10"), ComClass(MTInstruction.ClassId, MTInstruction.InterfaceId, MTInstruction.EventsId)> Public Class MTInstruction
     Public Const ClassId As String = "9132A4D0-3393-48BA-9CBB-9F2DCAF5140B"
     Public Const InterfaceId As String = "08CF2BA1-ACFF-450D-9F8F-4BD46A9899A3"
     Public Const EventsId As String = "83C43FF2-E499-4060-BDA1-B494E83E14A3"
