@@ -3,10 +3,10 @@ Imports System.Collections
 Imports System.Runtime.InteropServices
 Imports DotNetTraceLibrary
 ''' <summary>
-''' These three GUIDs must equal ClassId, InterfaceId and EventsId below. COM clients bind to these
-''' values, so changing either side breaks existing registrations.
+''' The COM identity comes from ClassId, InterfaceId and EventsId below. COM clients bind to these
+''' values, so changing them breaks existing registrations.
 ''' </summary>
-<ProgId("SelreNix.AllServletURL.10"), ComClass("7450B731-B02C-48C8-B4B0-5145D32960EB", "8307D08B-2378-40EE-8D86-6E0327B89C43", "E82306EE-55F6-43D8-A916-8D60342ACA58")> _
+<ProgId("SelreNix.AllServletURL.10"), ComClass(AllServletURL.ClassId, AllServletURL.InterfaceId, AllServletURL.EventsId)> _
 Public Class AllServletURL
 
     Public Const ClassId As String = "7450B731-B02C-48C8-B4B0-5145D32960EB"
