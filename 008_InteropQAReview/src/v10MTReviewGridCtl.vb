@@ -12,7 +12,7 @@ Imports DotNetTraceLibrary
 
 #End Region
 
-<Microsoft.VisualBasic.ComClass("807A5EDF-6A9F-4FAA-9AF8-8F37095B24DD", "D098925C-6EB2-4EF7-9691-9102DC53B558", "46CA550A-F3D2-4425-A93D-2257B580E9E0"), _
+<Microsoft.VisualBasic.ComClass(v10MTReviewGridCtl.ClassId, v10MTReviewGridCtl.InterfaceId, v10MTReviewGridCtl.EventsId), _
 ProgId("InteropQAReview.v10MTReviewGridCtl.10")> _
 Partial Public Class v10MTReviewGridCtl
 
@@ -21,8 +21,8 @@ Partial Public Class v10MTReviewGridCtl
 #Region "Com Registration Handlers - WinForms UserControls should not be Com Visible"
 
     ''' <summary>
-    ''' These GUIDs must equal the ComClass attribute arguments above. Registered COM clients bind
-    ''' to them, so changing either breaks existing registrations.
+    ''' The ComClass attribute above takes its GUIDs from here. Registered COM clients bind to them,
+    ''' so changing them breaks existing registrations.
     ''' </summary>
     Public Const ClassId As String = "807A5EDF-6A9F-4FAA-9AF8-8F37095B24DD"
     Public Const InterfaceId As String = "D098925C-6EB2-4EF7-9691-9102DC53B558"
